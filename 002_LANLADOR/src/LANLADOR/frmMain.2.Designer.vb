@@ -1,0 +1,76 @@
+Namespace LANLADOR
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TabControl1 As System.Windows.Forms.TabControl
+    Friend WithEvents tabLicenca As System.Windows.Forms.TabPage
+    Friend WithEvents tabProdavacPodesavanja As System.Windows.Forms.TabPage
+    Friend WithEvents btnProdavacPodesavanjaSnimi As System.Windows.Forms.Button
+    Private WithEvents Label1 As System.Windows.Forms.Label
+    Private WithEvents txtLPFRAdresa As System.Windows.Forms.TextBox
+    Private WithEvents lblAcceptLanguage As System.Windows.Forms.Label
+    Private WithEvents comboBoxAcceptLanguage As System.Windows.Forms.ComboBox
+    Private WithEvents lblPAC As Label
+    Private WithEvents txtPAC As TextBox
+    Private WithEvents lvlCertificateSubjectName As Label
+    Private WithEvents txtCertificateName1 As TextBox
+    Private WithEvents lblVSDCAddress As Label
+    Private WithEvents txtVSDCAddress As TextBox
+    Friend WithEvents tabPodesavanja As System.Windows.Forms.TabPage
+    Friend WithEvents btnSnimiPodesavanjaAplikacije As System.Windows.Forms.Button
+    Private WithEvents Label4 As System.Windows.Forms.Label
+    Private WithEvents txtUlaznaPutanja As System.Windows.Forms.TextBox
+    Private WithEvents Label5 As System.Windows.Forms.Label
+    Private WithEvents txtIzlaznaPutanja As System.Windows.Forms.TextBox
+    Friend WithEvents tabStampa As System.Windows.Forms.TabPage
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents cmbVelicinaStampe As System.Windows.Forms.ComboBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents cmbPos As System.Windows.Forms.ComboBox
+    Friend WithEvents btnSnimiPodesavanjaStampe As System.Windows.Forms.Button
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents cmbNacinStampe As System.Windows.Forms.ComboBox
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbBrojKaraktera As System.Windows.Forms.ComboBox
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents cmbUSBCOM As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbBaudRate As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbComNaziv As System.Windows.Forms.ComboBox
+    Friend WithEvents chkA4 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkLPFR As System.Windows.Forms.CheckBox
+    Friend WithEvents lblRadSa As System.Windows.Forms.Label
+    Friend WithEvents txtLicencirano As System.Windows.Forms.TextBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents dtIstekLicence As System.Windows.Forms.DateTimePicker
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents btnSnimiciLicencu As System.Windows.Forms.Button
+    Friend WithEvents btnProveriLicencu As System.Windows.Forms.Button
+    Friend WithEvents txtLicenca As System.Windows.Forms.TextBox
+    Friend WithEvents lblLicencaStatus As System.Windows.Forms.Label
+    Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents lblVerzija As System.Windows.Forms.Label
+    Friend WithEvents NotifyIcon1 As System.Windows.Forms.NotifyIcon
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents tabRacuni As TabPage
+    Friend WithEvents gridRacuni As DataGridView
+    Private WithEvents Label15 As Label
+    Private WithEvents Label14 As Label
+    Friend WithEvents btnPokazi As Button
+    Friend WithEvents DateDo As DateTimePicker
+    Friend WithEvents dateOD As DateTimePicker
+    Private WithEvents Label8 As Label
+    Private WithEvents TextBox1 As TextBox
+    Friend WithEvents picQR As PictureBox
+    Friend WithEvents lblIzabraniRacun As Label
+    Friend WithEvents Panel1 As Panel
+    Friend WithEvents Label16 As Label
+    Friend WithEvents Label17 As Label
+    Friend WithEvents lblURL As Label
+    Friend WithEvents chkBoxQR As CheckBox
+    Friend WithEvents grpLogo As GroupBox
+    Friend WithEvents btnIzaberi As Button
+    Friend WithEvents picBoxLogo As PictureBox
+End Class
+End Namespace

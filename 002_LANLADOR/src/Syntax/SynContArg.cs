@@ -1,0 +1,24 @@
+using System.IO;
+
+namespace Syntax
+{
+	using XML = Utilities.Utility;
+
+	public class SynContArg : SynExpr
+	{
+		public SynContArg(Where.Location w)
+			: base(w)
+		{
+		}
+
+		public override string PrettyPrintInline()
+		{
+			return "'contArg";
+		}
+
+		public override void RenderXML(TextWriter outp, int indent)
+		{
+			XML.PrintWithIndent(outp, indent, "<ContArg/>");
+		}
+	}
+}
