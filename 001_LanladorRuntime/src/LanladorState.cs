@@ -733,15 +733,15 @@ namespace LanladorRuntime {
             total = (total * radix) + digit
                   - ((long) Char.GetNumericValue ('0'));
             
-          } else if ((digit >= (long) 'a') &&
-              (digit <= (long) 'f')) {
-            total = (total * radix) + digit
-                  - ((long) Char.GetNumericValue ('a'))
+          } else if ((i.AllMatched[0] >= 'a') &&
+              (i.AllMatched[0] <= 'f')) {
+            total = (total * radix) + i.AllMatched[0]
+                  - ((long) 'a')
                   + 10;
             
           } else {
-            total = (total * radix) + digit
-                  - ((long) Char.GetNumericValue ('F'))
+            total = (total * radix) + i.AllMatched[0]
+                  - ((long) 'A')
                   + 10;
           } // if digit
         } // while convert

@@ -113,4 +113,44 @@ namespace LanladorRuntime {
     public static           ArrayList   FreeThreadSafeRefList = new ArrayList ();
   } // class LanladorThreadSafeRef
 
+  //  Intrinsic (cont). to read a thread-safe ref, and the cont. to write it:
+  //  the value lives in slot RefId of the running state's ThreadSafeRefValues,
+  //  so each thread has its own; a state that hasn't set it sees InitialValue.
+
+  class LanladorThreadSafeRefGet : LanladorCont {
+
+    public      int        RefId;
+    public      object     InitialValue;
+    public      LanladorThreadSafeRefGet (int id, object v) { RefId = id; InitialValue = v; }
+
+    public override void  _0CCall (LanladorState s) 
+    {
+      s.NextCont = Lanlador.GetFieldValue (s.ContArg, "_00return");
+      if (RefId < s.ThreadSafeRefValues.Count &&
+          s.ThreadSafeRefValues[RefId] != LanladorState.Uninitialized) {
+        s.ContArg = s.ThreadSafeRefValues[RefId];
+      } else {
+        s.ContArg = InitialValue;
+      }
+    } // _0CCall ()
+  } // class LanladorThreadSafeRefGet
+
+  class LanladorThreadSafeRefSet : LanladorCont {
+
+    public      int        RefId;
+    public      LanladorThreadSafeRefSet (int id) { RefId = id; }
+
+    public override void  _0CCall (LanladorState s) 
+    {
+      while (s.ThreadSafeRefValues.Count <= RefId) {
+        s.ThreadSafeRefValues.Add (LanladorState.Uninitialized);
+      }
+      s.ThreadSafeRefValues[RefId] = Lanlador.GetFieldValue ((
+                             Lanlador.GetFieldValue (s.ContArg, 
+                                               "_00args")), "_01");
+      s.NextCont = Lanlador.GetFieldValue (s.ContArg, "_00return");
+      s.ContArg = Lanlador.NilValue;
+    } // _0CCall ()
+  } // class LanladorThreadSafeRefSet
+
 } // namespace LanladorRuntime

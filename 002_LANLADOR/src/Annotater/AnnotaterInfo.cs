@@ -1,7 +1,6 @@
 namespace Annotater {
 	using System;
 	using where = Where.Location;
-	using CSTE = CSyntax.CSynExpr;
 	using SE = Syntax.SynExpr;
 	using SN = Syntax.SynName;
 	using SD = Syntax.SynDef;

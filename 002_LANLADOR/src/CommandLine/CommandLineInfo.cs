@@ -12,7 +12,7 @@ public string[] NamedKeys, NamedValues, UnnamedValues, TrailingValues;
 /*
 	Input format, one item per line:
 		# comment
-		name=value or name:value (optionally after '-')
+		name=value or name:value (optionally after '/', '-' or '--')
 			-> sets name = value (repeated names are joined with ';')
 		name	-> sets name
 		=value or :value	-> unnamed value
@@ -28,7 +28,7 @@ public CommandLineInfo(TextReader inputText)
 		if(input ^ ((Pattern.Is("#") & Pattern.NoneOf("\r\n")[0])
 			| (Pattern.AnyOf("\r\n"))[1])) {}
 		if(input ^ (
-			(Pattern.Is("-") | Pattern.Is("-/")[1, 2])[0, 1]
+			(Pattern.Is("/") | Pattern.Is("-")[1, 2])[0, 1]
 			& (Pattern.Letter())[1].Save("name")
 			& Pattern.AnyOf(":=")
 			& Pattern.NoneOf("\r\n")[0].Save("value"))) {
@@ -38,13 +38,13 @@ public CommandLineInfo(TextReader inputText)
                 } else 
                     named[input["name"]] = input["value"];
 		} else if(input ^ (
-			(Pattern.Is("-") | Pattern.Is("-/")[1, 2])[0, 1]
+			(Pattern.Is("/") | Pattern.Is("-")[1, 2])[0, 1]
 			& (Pattern.Letter())[1].Save("name")
 			& ((Pattern.AnyOf("\r\n")) | Pattern.Pos(-1)))) {
 			if(named.ContainsKey(input["name"]) == false)
                     named[input["name"]] = "";
 		} else if(input ^ (
-			(Pattern.Is("-") | Pattern.Is("-/")[1, 2])[0, 1]
+			(Pattern.Is("/") | Pattern.Is("-")[1, 2])[0, 1]
 			& Pattern.AnyOf(":=")
 			& Pattern.NoneOf("\r\n")[0].Save("value"))) {
 			unnamed.Add(input["value"]);

@@ -30,6 +30,14 @@ private TextWriter CurrentText;
 
 private static Hashtable CodeEmittingOptions = new Hashtable ();
 
+// C# operators of the "op_" builtins
+private static Hashtable CsOperators = new Hashtable {
+  {"Addition", "+"}, {"Subtraction", "-"}, {"Multiply", "*"}, {"Division", "/"},
+  {"Modulus", "%"}, {"Equality", "=="}, {"Inequality", "!="}, {"LessThan", "<"},
+  {"GreaterThan", ">"}, {"LessThanOrEqual", "<="}, {"GreaterThanOrEqual", ">="},
+  {"BitwiseAnd", "&"}, {"BitwiseOr", "|"}, {"ExclusiveOr", "^"},
+  {"LeftShift", "<<"}, {"RightShift", ">>"}};
+
 public CsEmitter (String n,
                  String fn,
                  Flattener.FlatObject[] fragments,
@@ -481,6 +489,7 @@ private void EmitFrags (ArrayList frags,
                                    "\";");
 	   if (UseTailCall)
 	      {WriteTrace ("tail. ccall");
+	       CurrentText.WriteLine ("  return;");
 	      }
            else
 	      {WriteTrace ("non-tail. ccall");
@@ -497,6 +506,7 @@ private void EmitFrags (ArrayList frags,
                                    "\";");
            if (UseTailCall)
 	      {WriteTrace ("tail. ccall");
+	       CurrentText.WriteLine ("  return;");
 	      }
            else
 	      {WriteTrace ("non-tail. ccall");
@@ -700,7 +710,7 @@ private void MakeBuiltInCall (String fnName, Flattener.FlatArg arg)
                                           Utilities.Utility.TupleFieldName (1),
                                           arg.Where),
                          eloc) + 
-               " - " +
+               " " + CsOperators [npi.UnpropertyName] + " " +
                CoerceOut (npi.ArgumentTypes[1].Name,
                          GetRuntimeField ("currentState.ArgSet", 
                                           Utilities.Utility.TupleFieldName (2),

@@ -73,6 +73,7 @@ foreach (string a in FlatBase.UsedAssemblies.Keys) {
 EmitTemplate ("start");
 
 foreach (FlatObject frag in fragments) {
+    argText["where"] = (ThisWhere = frag.Where.ToString ()).CsEscape ();
     int maxstack = maxstack_base + frag.MaxBuiltInArgCount;
     if (maxstack < maxstack_min) maxstack = maxstack_min;
     argText["maxstack"] = maxstack.ToString();
@@ -285,16 +286,20 @@ private void EmitComment (string text, Where.Location w)
 {
 if (!CodeEmittingOptions.ContainsKey ('v')) return;
 
+object where = argText["where"];
 argText["comment"] = text;
 argText["where"] = w.ToString ();
 EmitTemplate ("comment");
+argText["where"] = where;
 } // EmitComment
 
 private void EmitNote (string text)
 {
+object where = argText["where"];
 argText["comment"] = text;
 argText["where"] = "";
 EmitTemplate ("comment");
+argText["where"] = where;
 } // EmitNote
 
 private void EmitField (string name, FlatArg arg)
@@ -387,10 +392,10 @@ if (EmitTracing) EmitTemplate ("tracestartcatch2");
 
 foreach (FlatAction a in frags) {
     string concat = a.Where.ToString ();
+    argText["where"] = concat.CsEscape ();
     if (!(a is FlatCont)) {
 	if (concat != PreviousWhere) {
 	    if (EmitTracing) {
-		argText["where"] = concat.CsEscape ();
 		EmitTemplate ("tracewhere");
 		} else {
 		EmitNote (concat);
@@ -456,7 +461,7 @@ foreach (FlatAction a in frags) {
 	    EmitTemplate ("ccall");
 	    }
 	} else if (a is FlatCCallWithEH) {
-	argText["tailcomment"] = (tailCallOK ? "// " : "");
+	argText["tailcomment"] = (tailCallOK ? "" : "// ");
 	if (CodeEmittingOptions.ContainsKey ('b')) EmitTemplate ("trampstart");
 	EmitTemplate ("ccallargseh" + (CodeEmittingOptions.ContainsKey ('i') ?
 	                                 "il" :
@@ -469,7 +474,6 @@ foreach (FlatAction a in frags) {
 	    EmitTemplate ("ccall");
 	    }
 	} else if (a is FlatNotReached) {
-	argText["where"] = a.Where.ToString ().CsEscape ();
 	EmitTemplate ("notreached");
 	} else if (a is FlatAddToComplex) {
 	EmitTemplate ("addtocomplex", ((FlatAddToComplex)a).Expr);

@@ -56,13 +56,14 @@ public class FlatObject: FlatAction
 		     np.WrongnessInfo + ")", action.Where );
 	    }
 	    else
+	    {
+	    int x = ((FlatBuiltInCall) action).ArgCount;
+	    if (x > MaxBuiltInArgCount)
+	       MaxBuiltInArgCount = x;
 	    if (!(FlatBase.UsedBuiltIns.ContainsKey(s)))
 	    {
 	       FlatBase.UsedBuiltIns[s] = "BIF" + FlatBase.UsedBuiltInCount.ToString();
 	       FlatBase.UsedBuiltInCount ++;
-	       int x = ((FlatBuiltInCall) action).ArgCount;
-	       if (x > MaxBuiltInArgCount)
-		  MaxBuiltInArgCount = x;
 	       if (np.ArgumentTypes != null)
 	       {
 		  ArrayList arraylist = new ArrayList( np.ArgumentTypes );
@@ -89,6 +90,7 @@ public class FlatObject: FlatAction
 		       }
 	          }
 	       }
+	    }
 	    }
 	 }
       }

@@ -386,7 +386,7 @@ namespace Flattener {
         CurrentTarget.Result = new FlatHistoryPushArg(((SynHistoryPush)t).Id,
                                                       t.Where);
       else
-        Where.Location.Error("Unrecognized Syntactic Token in flattener: "
+        global::Where.Location.Error("Unrecognized Syntactic Token in flattener: "
                              + t.GetType().ToString(), t.Where);
     }
   }

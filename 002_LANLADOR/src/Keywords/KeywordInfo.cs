@@ -24,8 +24,10 @@ namespace Keywords
 			}
 			else
 			{
-				StropableKeywords = (System.Collections.Hashtable)KnownKeywords.Clone();
 				SetStropableKeywords();
+				StropableKeywords = (System.Collections.Hashtable)KnownKeywords.Clone();
+				KnownKeywords = new System.Collections.Hashtable();
+				SetFixedKeywords();
 			}
 		}
 

@@ -9,7 +9,6 @@ using LNU = Lexemes.LexNumber;
 using Syntax;
 using System;
 using System.Collections;
-using Bootstrap;
 using Utilities;
 using Where;
 using Lexemes;

@@ -1,6 +1,5 @@
 using System;
 using System.Collections;
-using Bootstrap;
 using Utilities;
 using Where;
 using Syntax;

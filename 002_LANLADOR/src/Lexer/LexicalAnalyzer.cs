@@ -26,7 +26,7 @@ namespace Lexer {
 				if (LexicalOptions.ContainsKey('s')) {
 					MatchingInput sepIn = new MatchingInput(f);
 					if (sepIn ^ (Pattern.NoneOf("/\\")[0] & Pattern.AnyOf("/\\"))[1])
-						UsedName = sepIn.Substring(sepIn.Pos);
+						UsedName = sepIn.Substring(sepIn.Pos).TrimEnd('"');
 				}
 				LineCount = 1;
 			}
@@ -77,7 +77,7 @@ namespace Lexer {
 
 		public LexicalToken Parse(System.IO.TextReader inputText, string sourceName, bool allowTemplating)
 		{
-			KeywordInfo.ResetKeywords(LexicalOptions.ContainsKey('k'));
+			KeywordInfo.ResetKeywords(!LexicalOptions.ContainsKey('k'));
 
 			ScanningInfo input = new ScanningInfo(inputText, sourceName);
 			if (allowTemplating && LexicalOptions.ContainsKey('t'))

@@ -545,11 +545,9 @@ namespace Parser
 					body = new SynNil (s.Where ());
 				else
 					body = ParseExpr (s);
-				if (!ParserOptions.ContainsKey ('o')) {
-					System.Collections.ArrayList l = new System.Collections.ArrayList ();
-					l.Add (body);
-					body = new SynTuple (l, s.Where ());
-				}
+				System.Collections.ArrayList l = new System.Collections.ArrayList ();
+				l.Add (body);
+				body = new SynTuple (l, s.Where ());
 				body = new SynBuiltInCall ("new void class [.module aflruntime.netmodule]LanladorRuntime.LanladorRefValue(object)", body, body.Where);
 				phrase.BaseName.AutoOperator = false;
 				if (phrase.IsOp)

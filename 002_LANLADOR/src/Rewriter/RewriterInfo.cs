@@ -80,10 +80,13 @@ namespace Rewriter
 	    // Make sure that the type of value will be an error.
 	    if(!EndsInCCall(s.Expr)) {
 	      if(RewriterOptions.ContainsKey('r'))
-	        s.Expr = MakeCCall(new Syntax.SynThrow(s.Expr.Where),
-	                           Rewrite(new Syntax.SynFrame(new ArrayList(),
-	                                                       null, null,
-	                                                       s.Expr.Where)));
+	        s.Expr = new Syntax.SynDo(Utility.MakeArrayList(new object[] {
+	                   s.Expr,
+	                   MakeCCall(new Syntax.SynThrow(s.Expr.Where),
+	                             Rewrite(new Syntax.SynFrame(new ArrayList(),
+	                                                         null, null,
+	                                                         s.Expr.Where)))
+	                 }), s.Expr.Where);
 	      else
 	        s.Expr = new Syntax.SynNotReturned(s.Expr, s.Expr.Where);
 	    }
@@ -226,7 +229,7 @@ namespace Rewriter
 	    Syntax.SynFrame s = (Syntax.SynFrame)t;
 	    return (s.Expr != null && s.AtEnd == null && EndsInCCall(s.Expr));
 	  }
-	  return (t is Syntax.SynCCall || t is Syntax.SynNotReturned);
+	  return (t is Syntax.SynCCall || t is Syntax.SynCCallWithEH || t is Syntax.SynNotReturned);
 	}
 
 	//Makes a 2 argument C call

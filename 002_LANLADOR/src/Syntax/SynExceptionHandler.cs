@@ -52,7 +52,14 @@ namespace Syntax
 
 		public override void RenderXML(TextWriter outp, int indent)
 		{
-			XML.PrintWithIndent(outp, indent, "<SynExceptionHandler/>");
+			if (Expr == null)
+			{
+				XML.PrintWithIndent(outp, indent, "<SynExceptionHandler/>");
+				return;
+			}
+			XML.PrintWithIndent(outp, indent, "<SynExceptionHandler>");
+			Expr.RenderXML(outp, indent + 1);
+			XML.PrintWithIndent(outp, indent, "</SynExceptionHandler>");
 		}
 	}
 }

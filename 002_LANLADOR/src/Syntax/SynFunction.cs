@@ -65,7 +65,7 @@ namespace Syntax
 			{
 				n += (I > 0 ? " " : "") + XML.XMLEscape(ArgNames[I]);
 			}
-			XML.PrintWithIndent(outp, indent, "<SynFunction " + (!HasArgNameList ? "argname" : "argnames") + "=\"" + n + "\"" + (Name == null ? "" : " name=\"" + XML.XMLEscape(Name) + "\"") + ">" + n);
+			XML.PrintWithIndent(outp, indent, "<SynFunction " + (!HasArgNameList ? "argname" : "argnames") + "=\"" + n + "\"" + (Name == null ? "" : " name=\"" + XML.XMLEscape(Name) + "\"") + ">");
 			Expr.RenderXML(outp, indent + 1);
 			XML.PrintWithIndent(outp, indent, "</SynFunction>");
 		}

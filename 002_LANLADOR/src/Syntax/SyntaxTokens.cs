@@ -125,15 +125,15 @@ namespace Syntax {
       int startidx = 0;
       string itemf = ( (SyntacticToken) ( items[0] ) ) . PrettyPrintInline ( );
       if ( itemf == null ) itemf = "";
-      else startidx ++;
+      else { startidx ++; itemf += s12; }
       if ( HaveNesting ) nxtindent = effectiveIndent;
       for ( int ii = startidx; ii < items.Count; ii++ )
       { ( (SyntacticToken) (items[ii]) ) . PrettyPrint (
           outp,
-          ( ii == 0 ) ? actualIndent : nxtindent,
+          ( ii == startidx ) ? actualIndent : nxtindent,
           nxtindent,
           false, false,
-          ( ii == 0 ) ? s1 + itemf : "",
+          ( ii == startidx ) ? s1 + itemf : "",
           ( ii >= items.Count - 1 ) ? s2 : s12
         );
       }

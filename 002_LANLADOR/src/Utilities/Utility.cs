@@ -7,7 +7,7 @@ using PatternMatching;
 
 namespace Utilities
 {
-	public class Utility
+	public static class Utility
   {
     public static Hashtable CharName;
     public static Hashtable NameChar;
@@ -45,7 +45,7 @@ namespace Utilities
     }
 
     // Convert string s to have escaped characters for C# strings
-    public static string CsEscape(string s)
+    public static string CsEscape(this string s)
     {
       MatchingInput mi = new MatchingInput(s);
       string result = "";
@@ -56,7 +56,7 @@ namespace Utilities
         else if (mi^Pattern.Is("\n")) result += "\\n";
         else if (mi^Pattern.Is("\r")) result += "\\r";
         else if (mi^Pattern.Is("\t")) result += "\\t";
-        else if (mi^Pattern.Move()) result += "\\(" + System.Convert.ToUInt32(mi.AllMatched[0]).ToString() + ")";
+        else if (mi^Pattern.Move()) result += mi.AllMatched[0] >= 160 ? mi.AllMatched : "\\u" + System.Convert.ToUInt32(mi.AllMatched[0]).ToString("X4");
         else break;
       }
       while (true);
@@ -97,7 +97,7 @@ namespace Utilities
     }
 
     // Convert name to a name that is legal in C#
-    public static string CsNameize(string name)
+    public static string CsNameize(this string name)
     {
       MatchingInput mi = new MatchingInput(name);
       if (mi^(Pattern.Is("_")&(Pattern.Letter()|Pattern.AnyOf("123456789")|Pattern.Is("_"))|Pattern.Letter())&(Pattern.Letter()|Pattern.Digit()|Pattern.Is("_"))[0]&Pattern.Pos(-1)) return name;
