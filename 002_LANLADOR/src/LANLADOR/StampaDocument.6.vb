@@ -165,7 +165,7 @@ Partial Public Class StampaDocument
                 iznosPDV = cenaSaPdv - cenaBezPorez
                 e.Graphics.DrawString(iznosPDV.ToString("n2", modLANLADOR.SrbijaStandardFormatBrojeva), fontA4, Brushes.Black, New Rectangle(610, offsetA4, 70, Convert.ToInt32(Visina)), format3)
                 ' Refund lines get a leading "-". TotalAmount itself is printed as it stands.
-                e.Graphics.DrawString(If(zadnjiPoslatiRacun.TransactionType = modLANLADOR.transactionTypes.Refund, "-", "") & zadnjiPoslatiRacun.Items(indArtikla).TotalAmount, fontA4, Brushes.Black, New Rectangle(680, offsetA4, 100, Convert.ToInt32(Visina)), format3)
+                e.Graphics.DrawString(If(zadnjiPoslatiRacun.TransactionType = VSDCRequestSubmitter.Models.TransactionType.Refund, "-", "") & zadnjiPoslatiRacun.Items(indArtikla).TotalAmount, fontA4, Brushes.Black, New Rectangle(680, offsetA4, 100, Convert.ToInt32(Visina)), format3)
                 ' The Double result is rounded on assignment to Integer, with ties going to the
                 ' even number. 52 characters gives 1.49, so 1 row; 53 gives 1.51, so 2 rows. The
                 ' name cell itself is three lines tall.
@@ -207,7 +207,7 @@ Partial Public Class StampaDocument
                 _offset = offsetA4
                 ' Labels run left-aligned from x 450. Amounts are right-aligned to x 770, which is
                 ' width plus widthr.
-                e.Graphics.DrawString(If(zadnjiPoslatiRacun.TransactionType = modLANLADOR.transactionTypes.Refund, "Ukupna refundacija: ", "Ukupan iznos: "), fontA4, Brushes.Black, New Rectangle(width, offsetA4, rightMargin, Convert.ToInt32(Visina)), format2)
+                e.Graphics.DrawString(If(zadnjiPoslatiRacun.TransactionType = VSDCRequestSubmitter.Models.TransactionType.Refund, "Ukupna refundacija: ", "Ukupan iznos: "), fontA4, Brushes.Black, New Rectangle(width, offsetA4, rightMargin, Convert.ToInt32(Visina)), format2)
                 e.Graphics.DrawString(zadnjiVraceniRacunPFR.totalAmount.ToString("n2", modLANLADOR.SrbijaStandardFormatBrojeva), fontA4, Brushes.Black, New Rectangle(width, offsetA4, widthr, Convert.ToInt32(Visina)), format3)
 
                 offset(Visina, False)

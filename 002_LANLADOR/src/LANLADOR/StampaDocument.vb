@@ -67,7 +67,7 @@ Partial Public Class StampaDocument
                 Case 1
                     AddHandler pd.PrintPage, AddressOf Me.StampajA4RacunPrireza
                 Case 2
-                    AddHandler pd.PrintPage, AddressOf Me.StampajA4Bradeto
+                    AddHandler pd.PrintPage, AddressOf Me.StampajA4Mercedes
                 Case 3
 
                 Case 4
@@ -280,7 +280,7 @@ Partial Public Class StampaDocument
         Dim zaglavljeVelicina As Integer = zaglavlje.Length
         ' This template is the body without its last 42 characters. It only feeds the line count
         ' used for the body height.
-        Dim sablonString = ostatakTekstaPosleZaglavlja.Remove(racunNizOdDvaSloga(1).Length - 42)
+        Dim sablonString = ostatakTekstaPosleZaglavlja.Remove(ostatakTekstaPosleZaglavlja.Length - 42)
         Dim sablonVelicinaNova As Integer = sablonString.Length
 
         Dim brojLinijaZaglavlje As Decimal = 0
@@ -314,9 +314,9 @@ Partial Public Class StampaDocument
         Dim ukupnaVisinaZaglavlja As Decimal = ((brLinijaZaglavlje + 1) * visinaStampe)
         Dim ukupnaVisinaHeader As Decimal = ((brLinija + 1) * visinaStampe)
 
-        ' Refund, Interim and Copy invoices use the True variant of the header. Every other type
-        ' uses the False variant.
-        If zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Refund Or zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Interim Or zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Copy Then
+        ' ProForma, Training and Copy invoices, the not-fiscal ones, use the True variant of the
+        ' header. Every other type uses the False variant.
+        If zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.ProForma Or zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Training Or zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Copy Then
             e.Graphics.DrawString(
               VratiHeaderFiskalniNeFiskalni(True),
  If(SirinaStampe = "57", fontOsnovni, fontZaBold),
@@ -410,10 +410,10 @@ Partial Public Class StampaDocument
         Else
             ukupnaVisina = ukupnaVisina + 205
         End If
-        ' On a Refund of a Sale, the customer signature line is printed only while
+        ' On the Copy of a Refund, the customer signature line is printed only while
         ' KOPIJAREFUNDACIJA is set. The flag is cleared right after drawing, so a later page or
         ' copy does not repeat it.
-        If zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Refund And zadnjiPoslatiRacun.TransactionType = VSDCRequestSubmitter.Models.TransactionType.Sale Then
+        If zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Copy And zadnjiPoslatiRacun.TransactionType = VSDCRequestSubmitter.Models.TransactionType.Refund Then
 
             If SirinaStampe = "57" Then
                 If KOPIJAREFUNDACIJA = True Then
@@ -455,10 +455,10 @@ Partial Public Class StampaDocument
             End If
         Else
 
-            If zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Refund Or zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Interim Or zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Copy Then
+            If zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.ProForma Or zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Training Or zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Copy Then
 
-                ' Refund, Interim and Copy footers start 12 units lower on 57 mm and 9 units lower
-                ' on wider paper.
+                ' ProForma, Training and Copy footers start 12 units lower on 57 mm and 9 units
+                ' lower on wider paper.
                 ukupnaVisina = ukupnaVisina + If(SirinaStampe = "57", 12, 9)
 
                 e.Graphics.DrawString(

@@ -59,6 +59,7 @@ Partial Public Class frmMain
         ' Settings must be loaded before the printer, folder, watcher and MySQL steps below, since
         ' they all read values filled in here.
         UcitavanjePodesavanja()
+        If lblVerzija.Text > Verzija Then frmAzurirajBazu.ShowDialog()
 
         If COMSTAMPA = True Then
             esc.IncijalizujStampac(ComPort, BaudRate)
@@ -184,30 +185,30 @@ From
         conSQLLITE.Close()
 
         ' Only the first row of each settings table is read, and an empty table throws here.
-        SertifikovanoIme = tablePodesavanjeProdavca(0)("CertificateNameCN")
-        LPFRAdresa = tablePodesavanjeProdavca(0)("LPFR")
-        VPFRAdresa = tablePodesavanjeProdavca(0)("VPFR")
+        SertifikovanoIme = tablePodesavanjeProdavca.Rows(0)("CertificateNameCN")
+        LPFRAdresa = tablePodesavanjeProdavca.Rows(0)("LPFR")
+        VPFRAdresa = tablePodesavanjeProdavca.Rows(0)("VPFR")
 
-        txtCertificateName.Text = tablePodesavanjeProdavca(0)("CertificateNameCN")
-        txtVSDCAddress.Text = tablePodesavanjeProdavca(0)("VPFR")
-        txtLPFRAdresa.Text = tablePodesavanjeProdavca(0)("LPFR")
-        txtPAC.Text = tablePodesavanjeProdavca(0)("PAC")
-        comboBoxAcceptLanguage.Text = tablePodesavanjeProdavca(0)("Jezik")
-        chkLPFR.Checked = tablePodesavanjeAplikacije(0)("SamoLPFR")
-        PAC = tablePodesavanjeProdavca(0)("PAC")
-        Jezik = tablePodesavanjeProdavca(0)("Jezik")
-        PinKod = tablePodesavanjeProdavca(0)("PinKod")
-        automatskiUnesiPinKod = tablePodesavanjeProdavca(0)("automatskoUnosenjePinKoda")
+        txtCertificateName.Text = tablePodesavanjeProdavca.Rows(0)("CertificateNameCN")
+        txtVSDCAddress.Text = tablePodesavanjeProdavca.Rows(0)("VPFR")
+        txtLPFRAdresa.Text = tablePodesavanjeProdavca.Rows(0)("LPFR")
+        txtPAC.Text = tablePodesavanjeProdavca.Rows(0)("PAC")
+        comboBoxAcceptLanguage.Text = tablePodesavanjeProdavca.Rows(0)("Jezik")
+        chkLPFR.Checked = tablePodesavanjeAplikacije.Rows(0)("SamoLPFR")
+        PAC = tablePodesavanjeProdavca.Rows(0)("PAC")
+        Jezik = tablePodesavanjeProdavca.Rows(0)("Jezik")
+        PinKod = tablePodesavanjeProdavca.Rows(0)("PinKod")
+        automatskiUnesiPinKod = tablePodesavanjeProdavca.Rows(0)("automatskoUnosenjePinKoda")
 
-        Verzija = tablePodesavanjeAplikacije(0)("Verzija")
-        importFolder = tablePodesavanjeAplikacije(0)("UlaznaPutanja")
-        exportFolder = tablePodesavanjeAplikacije(0)("IzlaznaPutanja")
-        mysqlKonekcioniString = tablePodesavanjeAplikacije(0)("MySqlKonekcija")
-        dozvoljenoPrekoracenjeLicence = tablePodesavanjeAplikacije(0)("dozvoljenoPrekoracenjeLicence")
-        BrojNakonKogTrebaProveritiLicencu = tablePodesavanjeAplikacije(0)("BrojNakonKogTrebaProveritiLicencu")
+        Verzija = tablePodesavanjeAplikacije.Rows(0)("Verzija")
+        importFolder = tablePodesavanjeAplikacije.Rows(0)("UlaznaPutanja")
+        exportFolder = tablePodesavanjeAplikacije.Rows(0)("IzlaznaPutanja")
+        mysqlKonekcioniString = tablePodesavanjeAplikacije.Rows(0)("MySqlKonekcija")
+        dozvoljenoPrekoracenjeLicence = tablePodesavanjeAplikacije.Rows(0)("dozvoljenoPrekoracenjeLicence")
+        BrojNakonKogTrebaProveritiLicencu = tablePodesavanjeAplikacije.Rows(0)("BrojNakonKogTrebaProveritiLicencu")
         'export import
-        txtUlaznaPutanja.Text = tablePodesavanjeAplikacije(0)("UlaznaPutanja")
-        txtIzlaznaPutanja.Text = tablePodesavanjeAplikacije(0)("IzlaznaPutanja")
+        txtUlaznaPutanja.Text = tablePodesavanjeAplikacije.Rows(0)("UlaznaPutanja")
+        txtIzlaznaPutanja.Text = tablePodesavanjeAplikacije.Rows(0)("IzlaznaPutanja")
 
         'dodela vrednosti varijablama.
         Dim tableStampa = New DataTable()
@@ -225,28 +226,28 @@ From
         End Try
         conSQLLITE.Close()
 
-        PDFStampac = tableStampa(0)("PDFStampac")
-        PodrazumevaniStampac = tableStampa(0)("PodrazumevaniStampac")
-        POSStampac = tableStampa(0)("PosStampac")
-        SirinaStampe = tableStampa(0)("VelicinaStampe")
-        NacinStampe = tableStampa(0)("NacinStampe")
-        BrojKaraktera = tableStampa(0)("BrojKaraktera")
-        A4Stampa = tableStampa(0)("A4")
-        A4Stampac = tableStampa(0)("A4Stampac")
-        PosaljiSlikuUmestoESC = tableStampa(0)("PosaljiSlikuUmestoQR")
-        StampajLogo = tableStampa(0)("StampajLogo")
-        CentrirajStampu = tableStampa(0)("CentrirajStampu")
+        PDFStampac = tableStampa.Rows(0)("PDFStampac")
+        PodrazumevaniStampac = tableStampa.Rows(0)("PodrazumevaniStampac")
+        POSStampac = tableStampa.Rows(0)("PosStampac")
+        SirinaStampe = tableStampa.Rows(0)("VelicinaStampe")
+        NacinStampe = tableStampa.Rows(0)("NacinStampe")
+        BrojKaraktera = tableStampa.Rows(0)("BrojKaraktera")
+        A4Stampa = tableStampa.Rows(0)("A4")
+        A4Stampac = tableStampa.Rows(0)("A4Stampac")
+        PosaljiSlikuUmestoESC = tableStampa.Rows(0)("PosaljiSlikuUmestoQR")
+        StampajLogo = tableStampa.Rows(0)("StampajLogo")
+        CentrirajStampu = tableStampa.Rows(0)("CentrirajStampu")
         'učitavanje logoa
         Try
             ' If either logo is missing or is not valid base64, the rest of this block is skipped,
             ' and that includes setting chkCentriraj.
-            LogoProdavca = Base64ToImage(tableStampa(0)("LogoSlika"))
+            LogoProdavca = Base64ToImage(tableStampa.Rows(0)("LogoSlika"))
             chkCentriraj.Checked = CentrirajStampu
             picBoxLogo.BackgroundImage = LogoProdavca
             lblRezolucijaTermal.Text = LogoProdavca.Width & " * " & LogoProdavca.Height
             logoProdavcaSirina = LogoProdavca.Width
             logoProdavcaVisina = LogoProdavca.Height
-            LogoA4 = Base64ToImage(tableStampa(0)("LogoA4"))
+            LogoA4 = Base64ToImage(tableStampa.Rows(0)("LogoA4"))
             picBoxLogoA4.BackgroundImage = LogoA4
             lblRezolucijaA4.Text = LogoA4.Width & " * " & LogoA4.Height
             logoA4Sirina = LogoA4.Width
@@ -264,13 +265,13 @@ From
         cmbNacinStampe.Text = NacinStampe
         cmbBrojKaraktera.Text = BrojKaraktera
 
-        BaudRate = tableStampa(0)("BaudRate")
-        ComPort = tableStampa(0)("COM")
+        BaudRate = tableStampa.Rows(0)("BaudRate")
+        ComPort = tableStampa.Rows(0)("COM")
         cmbComNaziv.Text = ComPort
         cmbBaudRate.Text = BaudRate
 
         ' Any value other than "USB" is treated as a serial port connection.
-        If tableStampa(0)("NacinPovezivanja") = "USB" Then
+        If tableStampa.Rows(0)("NacinPovezivanja") = "USB" Then
             COMSTAMPA = False
             USBStampac()
         Else

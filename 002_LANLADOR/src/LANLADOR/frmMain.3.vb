@@ -22,17 +22,6 @@ Partial Public Class frmMain
     ''' </summary>
     Public Sub SerijalizujTekstualniFajl(putanja As String)
 
-        ' These print flags live on the form and would otherwise carry over from the previous
-        ' file. NacinStampe is not among them.
-        A4Stampa = False
-        A4.ProsirenaStampa = False
-        textstampa = False
-
-        Dim op As New OPCIONAPOLJA
-        Dim a4Podaci As New A4Podaci
-
-        katBroj = New List(Of KatBrojPoRednomBroju)
-
         ' This counts before the date and licence checks, so rejected and missing files count too.
         ' It restarts at 0 only after an online licence fetch.
         BrojacIzdatihRacunaLicenca += 1
@@ -72,6 +61,27 @@ Partial Public Class frmMain
 
         End If
 
+        ObradiTekstualniFajl(putanja)
+
+    End Sub
+
+    ''' <summary>
+    ''' The processing of an order file that SerijalizujTekstualniFajl has let through its date and
+    ''' licence checks.
+    ''' </summary>
+    Public Sub ObradiTekstualniFajl(putanja As String)
+
+        ' These print flags live on the form and would otherwise carry over from the previous
+        ' file. NacinStampe is not among them.
+        A4Stampa = False
+        A4.ProsirenaStampa = False
+        textstampa = False
+
+        Dim op As New OPCIONAPOLJA
+        Dim a4Podaci As New A4Podaci
+
+        katBroj = New List(Of KatBrojPoRednomBroju)
+
         Dim brojacArtikala As Integer = 0
         REFUNDACIJA = False
         Dim myTimer As New System.Windows.Forms.Timer()
@@ -98,7 +108,7 @@ Partial Public Class frmMain
 
                 greska.Add("2 Fajl se koristi u drugom procesu. Greška: 5500")
 
-                PokaziToolTip("LANLADOR", "Fajl se koristi u drugom procesu. Greška: 5500", 5000, 1000)
+                PokaziToolTip("LANLADOR", "Fajl se koristi u drugom procesu. Greška: 5500", ToolTipIcon.Error, 5000)
 
                 ZapisiOdgovorUFajlu(greska, Replace(FILENAME, ".txt", ".ERR"))
 
@@ -165,7 +175,7 @@ Partial Public Class frmMain
 
                         Else
 
-                            PokreniDOCUMENTStampu(tekstPresekDnevni)
+                            PokreniDOCUMENTStampu(String.Join(vbCrLf, Lines.Select(Function(row) Mid(row.Replace(Chr(10), ""), 3))))
 
                         End If
 

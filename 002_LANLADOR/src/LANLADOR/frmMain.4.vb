@@ -120,7 +120,7 @@ Partial Public Class frmMain
                     Return "C"
                 End If
             Catch ex As Exception
-                PokaziToolTip("Stope nisu učitane u ESIR.", 3, 5000, 1000)
+                PokaziToolTip("LANLADOR", "Stope nisu učitane u ESIR.", ToolTipIcon.Error, 5000)
             End Try
 
         End If
@@ -170,7 +170,7 @@ Partial Public Class frmMain
     Private Sub PosaljiZahtev(ByVal invReq As InvoiceRequest, ByVal NazivFajla As String, ByVal PFRADRESA As String, ByVal VPRFiliLPFR As Integer)
         ' A missing reference number only writes an ERR file and shows a tooltip. Nothing returns
         ' here, so the request is still sent below.
-        If (invReq.InvoiceType = InvoiceType.CopyOfAnOriginal) Then
+        If (invReq.InvoiceType = InvoiceType.Copy) Then
             If IsNothing(invoiceRequest.ReferentDocumentNumber) = False Then
                 If invoiceRequest.ReferentDocumentNumber = "" Then
                     PokaziToolTip("LANLADOR", "Kopija računa mora imati referentni broj! Greška: 5100", ToolTipIcon.Error, 5000)
@@ -261,7 +261,7 @@ Partial Public Class frmMain
                 racun.modelState.Add(ms)
             End If
         Catch ex As Exception
-            PokaziToolTip("Greška prilikom deserijalizacije.", 2, 5000, 1000)
+            PokaziToolTip("LANLADOR", "Greška prilikom deserijalizacije.", ToolTipIcon.Error, 5000)
         End Try
 
         ' Any non-null message marks the reply as an error. Only a reply with no message goes on
@@ -400,7 +400,7 @@ Partial Public Class frmMain
         If error1 = False Then
             If REFUNDACIJA Then
                 KOPIJAREFUNDACIJA = True
-                SerijalizujTekstualniFajl(zadnjaPutanjaFajla)
+                ObradiTekstualniFajl(zadnjaPutanjaFajla)
                 IzbrisiFajl(zadnjaPutanjaFajla)
             Else
                 IzbrisiFajl(zadnjaPutanjaFajla)

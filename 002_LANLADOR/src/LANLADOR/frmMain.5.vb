@@ -99,10 +99,12 @@ Partial Public Class frmMain
             cmd.Parameters.AddWithValue("@Cena", item.UnitPrice.ToString())
             cmd.Parameters.AddWithValue("@UkupnaCena", item.TotalAmount.ToString())
             Try
-
+                conn.Open()
+                cmd.ExecuteNonQuery()
             Catch ex As Exception
                 UpisiLog("ERR", "Neuspešno upisivanje podataka u tabelu Racun_detalj. Greška: " & ex.Message, invoice.invoiceNumber)
             Finally
+                conn.Close()
             End Try
         Next
 
@@ -292,6 +294,7 @@ Partial Public Class frmMain
                 txtLicencirano.Text = ""
                 txtLicenca.Text = "Licenca nije valjana."
             End If
+            LicencaPodaci.istekLicence = dtIstekLicence.Value
         Else
             PribaviLicencuOnline()
             InicijalizujLicencu()
@@ -338,7 +341,7 @@ Partial Public Class frmMain
 
         End Try
         Dim dt As New DataTable
-        Dim adapter As New SQLiteDataAdapter("SELECT Datum FROM Racun ORDER BY Datum asc LIMIT 1", cnc)
+        Dim adapter As New SQLiteDataAdapter("SELECT Datum FROM Racun ORDER BY Datum desc LIMIT 1", cnc)
 
         Try
             adapter.Fill(dt)

@@ -324,25 +324,25 @@ Module modLANLADOR
         For Each placanje In artikli.Payment
             If placanje.PaymentType = PaymentType.Card Then
                 Dim tekst As String = "Уплаћено - Картица:"
-                sklop &= tekst & DesnoRavnanjeTekst(placanje.Amount.Value.ToString("n2", SrbijaStandardFormatBrojeva), tekst.Length, brojKaraktera) & vbNewLine
+                sklop &= tekst & DesnoRavnanjeTekst(placanje.Amount.ToString("n2", SrbijaStandardFormatBrojeva), tekst.Length, brojKaraktera) & vbNewLine
             ElseIf placanje.PaymentType = PaymentType.Cash Then
                 Dim tekst As String = "Уплаћено - Готовина:"
-                sklop &= tekst & DesnoRavnanjeTekst(placanje.Amount.Value.ToString("n2", SrbijaStandardFormatBrojeva), tekst.Length, brojKaraktera) & vbNewLine
+                sklop &= tekst & DesnoRavnanjeTekst(placanje.Amount.ToString("n2", SrbijaStandardFormatBrojeva), tekst.Length, brojKaraktera) & vbNewLine
             ElseIf placanje.PaymentType = PaymentType.Check Then
                 Dim tekst As String = "Уплаћено - Чек:"
-                sklop &= tekst & DesnoRavnanjeTekst(placanje.Amount.Value.ToString("n2", SrbijaStandardFormatBrojeva), tekst.Length, brojKaraktera) & vbNewLine
+                sklop &= tekst & DesnoRavnanjeTekst(placanje.Amount.ToString("n2", SrbijaStandardFormatBrojeva), tekst.Length, brojKaraktera) & vbNewLine
             ElseIf placanje.PaymentType = PaymentType.Voucher Then
                 Dim tekst As String = "Уплаћено - Ваучер:"
-                sklop &= tekst & DesnoRavnanjeTekst(placanje.Amount.Value.ToString("n2", SrbijaStandardFormatBrojeva), tekst.Length, brojKaraktera) & vbNewLine
+                sklop &= tekst & DesnoRavnanjeTekst(placanje.Amount.ToString("n2", SrbijaStandardFormatBrojeva), tekst.Length, brojKaraktera) & vbNewLine
             ElseIf placanje.PaymentType = PaymentType.WireTransfer Then
                 Dim tekst As String = "Уплаћено - Пренос на рачун:"
-                sklop &= tekst & DesnoRavnanjeTekst(placanje.Amount.Value.ToString("n2", SrbijaStandardFormatBrojeva), tekst.Length, brojKaraktera) & vbNewLine
+                sklop &= tekst & DesnoRavnanjeTekst(placanje.Amount.ToString("n2", SrbijaStandardFormatBrojeva), tekst.Length, brojKaraktera) & vbNewLine
             ElseIf placanje.PaymentType = PaymentType.MobileMoney Then
                 Dim tekst As String = "Уплаћено - Инстант плаћање:"
-                sklop &= tekst & DesnoRavnanjeTekst(placanje.Amount.Value.ToString("n2", SrbijaStandardFormatBrojeva), tekst.Length, brojKaraktera) & vbNewLine
+                sklop &= tekst & DesnoRavnanjeTekst(placanje.Amount.ToString("n2", SrbijaStandardFormatBrojeva), tekst.Length, brojKaraktera) & vbNewLine
             ElseIf placanje.PaymentType = PaymentType.Other Then
                 Dim tekst As String = "Уплаћено - Друго:"
-                sklop &= tekst & DesnoRavnanjeTekst(placanje.Amount.Value.ToString("n2", SrbijaStandardFormatBrojeva), tekst.Length, brojKaraktera) & vbNewLine
+                sklop &= tekst & DesnoRavnanjeTekst(placanje.Amount.ToString("n2", SrbijaStandardFormatBrojeva), tekst.Length, brojKaraktera) & vbNewLine
             End If
 
         Next
@@ -1041,7 +1041,7 @@ PRAGMA foreign_keys = 1;"
                 con.Open()
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
-                frmMain.PokaziToolTip("Greška prilikom ažuriranja", "Došlo je do greške priliko ažuriranja programa. Molimo Vas da prijavite grešku." & ex.Message, 5000, 1000)
+                frmMain.PokaziToolTip("Greška prilikom ažuriranja", "Došlo je do greške priliko ažuriranja programa. Molimo Vas da prijavite grešku." & ex.Message, ToolTipIcon.Error, 5000)
             Finally
                 con.Close()
             End Try
@@ -1093,7 +1093,7 @@ PRAGMA foreign_keys = 1;"
                 con.Open()
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
-                frmMain.PokaziToolTip("Greška prilikom ažuriranja", "Došlo je do greške priliko ažuriranja programa. Molimo Vas da prijavite grešku." & ex.Message, 5000, 1000)
+                frmMain.PokaziToolTip("Greška prilikom ažuriranja", "Došlo je do greške priliko ažuriranja programa. Molimo Vas da prijavite grešku." & ex.Message, ToolTipIcon.Error, 5000)
             Finally
                 con.Close()
             End Try
@@ -1147,7 +1147,7 @@ PRAGMA foreign_keys = 1;"
                 con.Open()
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
-                frmMain.PokaziToolTip("Greška prilikom ažuriranja", "Došlo je do greške priliko ažuriranja programa. Molimo Vas da prijavite grešku." & ex.Message, 5000, 1000)
+                frmMain.PokaziToolTip("Greška prilikom ažuriranja", "Došlo je do greške priliko ažuriranja programa. Molimo Vas da prijavite grešku." & ex.Message, ToolTipIcon.Error, 5000)
             Finally
                 con.Close()
             End Try
@@ -1206,7 +1206,7 @@ PRAGMA foreign_keys = 1;"
                 con1.Open()
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
-                frmMain.PokaziToolTip("Greška prilikom ažuriranja", "Došlo je do greške priliko ažuriranja programa. Molimo Vas da prijavite grešku." & ex.Message, 5000, 1000)
+                frmMain.PokaziToolTip("Greška prilikom ažuriranja", "Došlo je do greške priliko ažuriranja programa. Molimo Vas da prijavite grešku." & ex.Message, ToolTipIcon.Error, 5000)
             Finally
                 con1.Close()
             End Try
@@ -1223,7 +1223,7 @@ WHERE ID = 0"
                 con.Open()
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
-                frmMain.PokaziToolTip("Greška prilikom ažuriranja", "Došlo je do greške priliko ažuriranja programa. Molimo Vas da prijavite grešku." & ex.Message, 5000, 1000)
+                frmMain.PokaziToolTip("Greška prilikom ažuriranja", "Došlo je do greške priliko ažuriranja programa. Molimo Vas da prijavite grešku." & ex.Message, ToolTipIcon.Error, 5000)
             Finally
                 con.Close()
             End Try
