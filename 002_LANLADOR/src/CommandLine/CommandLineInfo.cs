@@ -26,7 +26,7 @@ public CommandLineInfo(TextReader inputText)
 
 	while(true) {
 		if(input ^ ((Pattern.Is("#") & Pattern.NoneOf("\r\n")[0])
-			| (Pattern.AnyOf("\r\n"))[1])) {}
+			| Pattern.AnyOf("\r\n"))[1]) {}
 		if(input ^ (
 			(Pattern.Is("/") | Pattern.Is("-")[1, 2])[0, 1]
 			& (Pattern.Letter())[1].Save("name")

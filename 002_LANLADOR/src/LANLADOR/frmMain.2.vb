@@ -65,7 +65,7 @@ Partial Public Class frmMain
             esc.IncijalizujStampac(ComPort, BaudRate)
         End If
 
-        IO.Directory.CreateDirectory($"{IO.Path.GetDirectoryName(Application.ExecutablePath)}\\Priprema")
+        IO.Directory.CreateDirectory($"{IO.Path.GetDirectoryName(Application.ExecutablePath)}\\priprema")
         If Not exportFolder = "" Then IO.Directory.CreateDirectory(exportFolder)
         If Not importFolder = "" Then IO.Directory.CreateDirectory(importFolder)
         ' The export folder is cleared before the watcher starts, and the watcher only reacts to
