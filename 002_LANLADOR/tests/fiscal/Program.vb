@@ -13,24 +13,32 @@ Imports LANLADOR
 Public Class Program
     Public Shared ReadOnly Folder As String = Path.GetDirectoryName(Application.ExecutablePath)
     Public Shared ReadOnly Run As String = Path.Combine(Folder, "run")
+    Public Shared ReadOnly Import As String = Path.Combine(Run, "import")
     Public Shared Form As frmMain
     ''' <summary>The answer to the message boxes, and the texts of those answered.</summary>
     Public Shared Answer As DialogResult = DialogResult.OK
     Public Shared ReadOnly Messages As New List(Of String)
-    Private Shared processor As Process
+    Private Shared ReadOnly processors As New Dictionary(Of Integer, Process)
+    Private Shared uiThread As Thread
+    ''' <summary>A control of the program's thread whose window, unlike the form's, never changes.</summary>
+    Private Shared invoker As Control
 
     Shared Sub New()
         Dim answering As New Thread(AddressOf AnswerDialogs) With {.IsBackground = True}
         answering.Start()
-        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() StopProcessor()
+        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() StopProcessors()
     End Sub
 
     ''' <summary>
-    ''' Fresh databases and folders, then the program's own start; settings may be changed first.
+    ''' Fresh databases, folders and no licence file, then the program's own start; the SQL given
+    ''' changes the settings first.
     ''' </summary>
     Public Shared Sub Start(Optional settings As String = "")
+        If Form IsNot Nothing Then Quit()
         If Directory.Exists(Run) Then Directory.Delete(Run, True)
-        Directory.CreateDirectory(Run)
+        Directory.CreateDirectory(Path.Combine(Run, "export"))
+        Directory.CreateDirectory(Import)
+        File.Delete(Path.Combine(Folder, "licenca.txt"))
         RawPrinterHelper.Folder = Path.Combine(Run, "printers")
         For Each baza In {"LANLADOR", "AFLR"}
             File.Delete(Path.Combine(Folder, baza & ".db"))
@@ -46,20 +54,30 @@ Public Class Program
     ''' </summary>
     Public Shared Sub Restart()
         If Form IsNot Nothing Then Quit()
-        Dim ui As New Thread(Sub() Global.My.MyApplication.Main(New String() {}))
-        ui.SetApartmentState(ApartmentState.STA)
-        ui.IsBackground = True
-        ui.Start()
-        Dim status As String = Path.Combine(Run, "import", "status.txt")
-        Wait(Function() File.Exists(status))
+        File.Delete(Path.Combine(Import, "status.txt"))
+        ' What a new process would start with.
+        modLANLADOR.IskljuciLANLADOR = False
+        modLANLADOR.KOPIJAREFUNDACIJA = False
+        modLANLADOR.isPrinterOnline = True
+        uiThread = New Thread(Sub() Global.My.MyApplication.Main(New String() {}))
+        uiThread.SetApartmentState(ApartmentState.STA)
+        uiThread.IsBackground = True
+        uiThread.Start()
+        Wait(Function() File.Exists(Path.Combine(Import, "status.txt")))
         Form = Application.OpenForms.OfType(Of frmMain).Single()
-        OnUi(Sub() Form.WindowState = FormWindowState.Minimized)
+        Form.Invoke(Sub()
+                        invoker = New Control()
+                        invoker.CreateControl()
+                    End Sub)
+        SyncLock Messages
+            Messages.Clear()
+        End SyncLock
     End Sub
 
     ''' <summary>Izlaz, the program's own exit.</summary>
     Public Shared Sub Quit()
-        OnUi(Sub() Form.Button1.PerformClick())
-        Wait(Function() Not Application.OpenForms.OfType(Of frmMain).Any())
+        Raise("Button1_Click", EventArgs.Empty)
+        uiThread.Join()
         Form = Nothing
     End Sub
 
@@ -68,8 +86,32 @@ Public Class Program
         Return Form.Controls.Find(name, True).OfType(Of T).Single()
     End Function
 
+    ''' <summary>A click on a button of the main window, on its tab.</summary>
+    Public Shared Sub Click(name As String)
+        OnUi(Sub()
+                 Dim button As Button = Find(Of Button)(name)
+                 If TypeOf button.Parent Is TabPage Then Form.TabControl1.SelectedTab = button.Parent
+                 button.PerformClick()
+             End Sub)
+    End Sub
+
+    ''' <summary>One of the main window's own handlers, called as its event would.</summary>
+    Public Shared Sub Raise(handler As String, e As EventArgs)
+        OnUi(Sub() GetType(frmMain).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Form, {Form, e}))
+    End Sub
+
+    ''' <summary>A value read, or an action done, on the program's thread.</summary>
+    Public Shared Function Ui(Of T)(value As Func(Of T)) As T
+        Dim result As IAsyncResult = invoker.BeginInvoke(value)
+        If Not result.AsyncWaitHandle.WaitOne(60000) Then Throw New TimeoutException("The program's thread doesn't answer.")
+        Return invoker.EndInvoke(result)
+    End Function
+
     Public Shared Sub OnUi(action As Action)
-        Form.Invoke(action)
+        Ui(Function()
+               action()
+               Return True
+           End Function)
     End Sub
 
     Public Shared Function Sql(baza As String, text As String, Optional run As String = "") As DataTable
@@ -91,34 +133,50 @@ Public Class Program
     End Sub
 
     ''' <summary>
-    ''' The fiscal processor stand-in on port 17555, as the settings' LPFR, optionally with a PIN.
+    ''' The fiscal processor stand-in: on 17555 it is the settings' LPFR, on 17556 their VPFR.
     ''' </summary>
     Public Shared Sub StartProcessor(Optional pin As String = "", Optional port As Integer = 17555)
-        StopProcessor()
-        processor = Process.Start(New ProcessStartInfo("mono", "FiscalProcessor.exe " & port & " " & pin) With {
+        StopProcessor(port)
+        processors(port) = Process.Start(New ProcessStartInfo("mono", "FiscalProcessor.exe " & port & " " & pin) With {
             .WorkingDirectory = Folder, .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-        processor.StandardOutput.ReadLine()
+        processors(port).StandardOutput.ReadLine()
     End Sub
 
-    Public Shared Sub StopProcessor()
-        If processor IsNot Nothing AndAlso Not processor.HasExited Then processor.Kill()
-        processor = Nothing
+    Public Shared Sub StopProcessor(Optional port As Integer = 17555)
+        If processors.ContainsKey(port) AndAlso Not processors(port).HasExited Then processors(port).Kill()
+        processors.Remove(port)
+    End Sub
+
+    Public Shared Sub StopProcessors()
+        For Each port In processors.Keys.ToArray()
+            StopProcessor(port)
+        Next
     End Sub
 
     ''' <summary>
     ''' An order file as the export folder would receive it, processed by the program behind its
-    ''' date and licence checks; returns the reply file's lines from the import folder.
+    ''' date and licence checks ("|" stands for a tab); returns the reply file's extension and lines.
     ''' </summary>
     Public Shared Function Order(text As String, Optional name As String = "r1.txt") As String()
         Dim orders As String = Path.Combine(Run, "orders")
         Directory.CreateDirectory(orders)
         File.WriteAllText(Path.Combine(orders, name), text.Replace("|", vbTab))
         Form.ObradiTekstualniFajl(Path.Combine(orders, name))
-        Dim reply As String = Directory.GetFiles(Path.Combine(Run, "import"), Path.GetFileNameWithoutExtension(name) & ".*").SingleOrDefault()
-        If reply Is Nothing Then Return New String() {}
-        Dim lines As String() = File.ReadAllLines(reply)
-        File.Move(reply, reply & ".read")
-        Return {Path.GetExtension(reply)}.Concat(lines).ToArray()
+        Return Reply(name)
+    End Function
+
+    ''' <summary>The reply to an order file, taken out of the import folder.</summary>
+    Public Shared Function Reply(name As String) As String()
+        Dim file As String = Directory.GetFiles(Import, Path.GetFileNameWithoutExtension(name) & ".*").SingleOrDefault()
+        If file Is Nothing Then Return New String() {}
+        Dim lines As String() = IO.File.ReadAllLines(file)
+        IO.File.Delete(file)
+        Return {Path.GetExtension(file)}.Concat(lines).ToArray()
+    End Function
+
+    ''' <summary>The log's messages, newest last.</summary>
+    Public Shared Function Log() As String()
+        Return Sql("LANLADOR", "SELECT LogPoruka FROM LOG").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString()).ToArray()
     End Function
 
     Private Shared Sub AnswerDialogs()
