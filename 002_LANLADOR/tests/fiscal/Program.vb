@@ -15,9 +15,14 @@ Public Class Program
     Public Shared ReadOnly Run As String = Path.Combine(Folder, "run")
     Public Shared ReadOnly Import As String = Path.Combine(Run, "import")
     Public Shared Form As frmMain
-    ''' <summary>The answer to the message boxes, and the texts of those answered.</summary>
+    ''' <summary>
+    ''' The answers to the next message boxes, then Answer; the texts of those answered; what a user
+    ''' does in the program's other dialogs.
+    ''' </summary>
+    Public Shared ReadOnly Answers As New Queue(Of DialogResult)
     Public Shared Answer As DialogResult = DialogResult.OK
     Public Shared ReadOnly Messages As New List(Of String)
+    Public Shared OnDialog As Action(Of Form)
     Private Shared ReadOnly processors As New Dictionary(Of Integer, Process)
     Private Shared uiThread As Thread
     ''' <summary>A control of the program's thread whose window, unlike the form's, never changes.</summary>
@@ -26,15 +31,17 @@ Public Class Program
     Shared Sub New()
         Dim answering As New Thread(AddressOf AnswerDialogs) With {.IsBackground = True}
         answering.Start()
-        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() StopProcessors()
+        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub()
+                                                            StopProcessors()
+                                                            Izlaz()
+                                                        End Sub
     End Sub
 
     ''' <summary>
-    ''' Fresh databases, folders and no licence file, then the program's own start; the SQL given
+    ''' Fresh databases, folders and no licence file, then the program's start; the SQL given
     ''' changes the settings first.
     ''' </summary>
     Public Shared Sub Start(Optional settings As String = "")
-        If Form IsNot Nothing Then Quit()
         If Directory.Exists(Run) Then Directory.Delete(Run, True)
         Directory.CreateDirectory(Path.Combine(Run, "export"))
         Directory.CreateDirectory(Import)
@@ -49,36 +56,48 @@ Public Class Program
         Restart()
     End Sub
 
+    ''' <summary>Izlaz, the program's own exit, before this process ends.</summary>
+    Public Shared Sub Izlaz()
+        If Form Is Nothing OrElse Not uiThread.IsAlive Then Return
+        invoker.BeginInvoke(Sub() Form.Button1.PerformClick())
+        uiThread.Join(10000)
+        Form = Nothing
+    End Sub
+
     ''' <summary>
-    ''' The program's start on the databases as they are; returns when the main window has loaded.
+    ''' The start on the databases as they are; returns when the main window has loaded. Mono's
+    ''' Windows Forms holds to one program thread, so the first start is the program's own, and a
+    ''' later one runs its window's Load again, which is the start's work.
     ''' </summary>
     Public Shared Sub Restart()
-        If Form IsNot Nothing Then Quit()
-        File.Delete(Path.Combine(Import, "status.txt"))
         ' What a new process would start with.
         modLANLADOR.IskljuciLANLADOR = False
         modLANLADOR.KOPIJAREFUNDACIJA = False
         modLANLADOR.isPrinterOnline = True
+        SyncLock Messages
+            Messages.Clear()
+        End SyncLock
+        Answers.Clear()
+        Answer = DialogResult.OK
+        OnDialog = Nothing
+        File.Delete(Path.Combine(Import, "status.txt"))
+        If Form IsNot Nothing Then
+            Raise("frmMain_Load", EventArgs.Empty)
+            Return
+        End If
         uiThread = New Thread(Sub() Global.My.MyApplication.Main(New String() {}))
         uiThread.SetApartmentState(ApartmentState.STA)
         uiThread.IsBackground = True
         uiThread.Start()
         Wait(Function() File.Exists(Path.Combine(Import, "status.txt")))
         Form = Application.OpenForms.OfType(Of frmMain).Single()
+        ' Mono may miss the wake-up of the program's thread for a call from another thread; a timer
+        ' keeps it looking.
         Form.Invoke(Sub()
                         invoker = New Control()
                         invoker.CreateControl()
+                        Dim awake As New Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
                     End Sub)
-        SyncLock Messages
-            Messages.Clear()
-        End SyncLock
-    End Sub
-
-    ''' <summary>Izlaz, the program's own exit.</summary>
-    Public Shared Sub Quit()
-        Raise("Button1_Click", EventArgs.Empty)
-        uiThread.Join()
-        Form = Nothing
     End Sub
 
     ''' <summary>A control of the main window by its name.</summary>
@@ -174,6 +193,33 @@ Public Class Program
         Return {Path.GetExtension(file)}.Concat(lines).ToArray()
     End Function
 
+    ''' <summary>The jobs sent to the POS printer in ESC mode, as code page 1251 text.</summary>
+    Public Shared Function Printed() As String()
+        Dim printer As String = Path.Combine(Run, "printers", "PDF")
+        If Not Directory.Exists(printer) Then Return New String() {}
+        Return Directory.GetFiles(printer).OrderBy(Function(f) f).Select(Function(f) Text.Encoding.GetEncoding(1251).GetString(File.ReadAllBytes(f))).ToArray()
+    End Function
+
+    ''' <summary>The text of the PDF that the CUPS queue PDF leaves for what the action prints.</summary>
+    Public Shared Function Pdf(action As Action) As String
+        Dim folder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Directory.CreateDirectory(folder)
+        Dim before As String() = Directory.GetFiles(folder)
+        action()
+        Dim made As String = Nothing
+        Wait(Function()
+                 made = Directory.GetFiles(folder).Except(before).FirstOrDefault()
+                 Return made IsNot Nothing
+             End Function)
+        Thread.Sleep(1000)
+        Dim text As New Process With {.StartInfo = New ProcessStartInfo("pdftotext", "-layout """ & made & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}}
+        text.Start()
+        Dim result As String = text.StandardOutput.ReadToEnd()
+        text.WaitForExit()
+        File.Delete(made)
+        Return result
+    End Function
+
     ''' <summary>The log's messages, newest last.</summary>
     Public Shared Function Log() As String()
         Return Sql("LANLADOR", "SELECT LogPoruka FROM LOG").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString()).ToArray()
@@ -181,16 +227,22 @@ Public Class Program
 
     Private Shared Sub AnswerDialogs()
         Dim text As FieldInfo = Nothing
+        Dim answered As New HashSet(Of Form)
         Do
             Thread.Sleep(200)
             Try
-                For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                    If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
+                For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o.Visible AndAlso Not answered.Contains(o)).ToArray()
+                    If f.GetType().Name = "MessageBoxForm" Then
                         If text Is Nothing Then text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                        Dim result As DialogResult = If(Answers.Count > 0, Answers.Dequeue(), Answer)
                         SyncLock Messages
                             Messages.Add(text.GetValue(f))
                         End SyncLock
-                        f.Invoke(Sub() f.DialogResult = Answer)
+                        answered.Add(f)
+                        f.BeginInvoke(Sub() f.DialogResult = result)
+                    ElseIf f.Modal AndAlso OnDialog IsNot Nothing Then
+                        answered.Add(f)
+                        f.BeginInvoke(Sub() OnDialog(f))
                     End If
                 Next
             Catch ex As InvalidOperationException
