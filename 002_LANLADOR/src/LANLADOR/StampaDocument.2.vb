@@ -298,7 +298,7 @@ Partial Public Class StampaDocument
 
                 ' When the cursor gets within 50 units of the printable height, the page ends.
                 ' indArtikla is left at the current item so the next call resumes from it.
-                If offsetA4 >= e.PageSettings.PrintableArea.Height - 50 Then
+                If offsetA4 >= e.PageBounds.Height - 50 Then
 
                     e.HasMorePages = True
                     offsetA4 = 40

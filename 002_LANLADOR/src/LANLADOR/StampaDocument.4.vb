@@ -373,9 +373,9 @@ Partial Public Class StampaDocument
                 ' 52-character name gives 1.49, which rounds to 1.
                 i4 = zadnjiPoslatiRacun.Items(indArtikla).Name.Length / 35
                 offset((visina_reda) * i4, False)
-                ' The break test uses PrintableArea.Height minus 50. The page footer, by contrast,
-                ' is placed from PaperSize.Height.
-                If offsetA4 >= e.PageSettings.PrintableArea.Height - 50 Then
+                ' The break test uses the page's height minus 50, as the page footer is placed from
+                ' PaperSize.Height (Mono gives no PrintableArea).
+                If offsetA4 >= e.PageBounds.Height - 50 Then
                     e.HasMorePages = True
                     offsetA4 = 40
                     Exit Sub

@@ -175,7 +175,7 @@ Partial Public Class StampaDocument
                 ' Page break inside the item table. offsetA4 is reset for the next page and the
                 ' loop is left before odstampaoArtikle is set, so the items continue from
                 ' indArtikla.
-                If offsetA4 >= e.PageSettings.PrintableArea.Height - 50 Then
+                If offsetA4 >= e.PageBounds.Height - 50 Then
                     e.HasMorePages = True
                     offsetA4 = 40
 

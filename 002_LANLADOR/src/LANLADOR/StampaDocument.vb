@@ -123,7 +123,7 @@ Partial Public Class StampaDocument
         Finally
             ' Runs whether printing succeeded or failed. It restores the ESC print mode when the
             ' main form's selector shows ESC.
-            If frmMain.cmbNacinStampe.Text = "ESC" Then
+            If CType(Application.OpenForms("frmMain"), frmMain).cmbNacinStampe.Text = "ESC" Then
                 NacinStampe = "ESC"
             End If
         End Try

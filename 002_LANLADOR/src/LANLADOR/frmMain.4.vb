@@ -146,8 +146,6 @@ Partial Public Class frmMain
     ''' never equals "200", so callers treat the VPFR as unavailable.
     ''' </summary>
     Private Function ProveriDaLiJeVPFRDostupan() As String
-        ' The status is reset first so a failed query cannot leave the previous status in place.
-        modLANLADOR.Status = New StatusTakse
 
         Try
             Dim VSDCAC As New VSDCApiProxy("", SertifikovanoIme, PAC, Jezik, 1)

@@ -162,7 +162,10 @@ Public Class Program
     End Sub
 
     Public Shared Sub StopProcessor(Optional port As Integer = 17555)
-        If processors.ContainsKey(port) AndAlso Not processors(port).HasExited Then processors(port).Kill()
+        If processors.ContainsKey(port) AndAlso Not processors(port).HasExited Then
+            processors(port).Kill()
+            processors(port).WaitForExit()
+        End If
         processors.Remove(port)
     End Sub
 
