@@ -25,8 +25,11 @@ Public Class Program
     Public Shared OnDialog As Action(Of Form)
     Private Shared ReadOnly processors As New Dictionary(Of Integer, Process)
     Private Shared uiThread As Thread
-    ''' <summary>A control of the program's thread whose window, unlike the form's, never changes.</summary>
-    Private Shared invoker As Control
+    ''' <summary>
+    ''' What the tests do on the program's thread, taken up there by a timer: Mono may miss the wake-up
+    ''' of that thread for a call from another.
+    ''' </summary>
+    Private Shared ReadOnly calls As New Concurrent.ConcurrentQueue(Of Action)
 
     Shared Sub New()
         Dim answering As New Thread(AddressOf AnswerDialogs) With {.IsBackground = True}
@@ -51,7 +54,7 @@ Public Class Program
             File.Delete(Path.Combine(Folder, baza & ".db"))
             Sql(baza, File.ReadAllText(Path.Combine(Folder, baza & ".sql")))
         Next
-        Sql("LANLADOR", "UPDATE PodesavanjeAplikacije SET UlaznaPutanja = @run || '/import', IzlaznaPutanja = @run || '/export';
+        Sql("LANLADOR", "UPDATE PodesavanjeAplikacije SET UlaznaPutanja = @value || '/import', IzlaznaPutanja = @value || '/export';
                          UPDATE PodesavanjaProdavca SET LPFR = 'http://127.0.0.1:17555/api/v3', VPFR = 'http://127.0.0.1:17556/api/v3';" & settings, Run)
         Restart()
     End Sub
@@ -59,7 +62,7 @@ Public Class Program
     ''' <summary>Izlaz, the program's own exit, before this process ends.</summary>
     Public Shared Sub Izlaz()
         If Form Is Nothing OrElse Not uiThread.IsAlive Then Return
-        invoker.BeginInvoke(Sub() Form.Button1.PerformClick())
+        calls.Enqueue(Sub() Form.Button1.PerformClick())
         uiThread.Join(10000)
         Form = Nothing
     End Sub
@@ -91,12 +94,14 @@ Public Class Program
         uiThread.Start()
         Wait(Function() File.Exists(Path.Combine(Import, "status.txt")))
         Form = Application.OpenForms.OfType(Of frmMain).Single()
-        ' Mono may miss the wake-up of the program's thread for a call from another thread; a timer
-        ' keeps it looking.
         Form.Invoke(Sub()
-                        invoker = New Control()
-                        invoker.CreateControl()
-                        Dim awake As New Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
+                        Dim awake As New Windows.Forms.Timer With {.Interval = 50, .Enabled = True}
+                        AddHandler awake.Tick, Sub()
+                                                   Dim action As Action = Nothing
+                                                   Do While calls.TryDequeue(action)
+                                                       action()
+                                                   Loop
+                                               End Sub
                     End Sub)
     End Sub
 
@@ -109,7 +114,11 @@ Public Class Program
     Public Shared Sub Click(name As String)
         OnUi(Sub()
                  Dim button As Button = Find(Of Button)(name)
-                 If TypeOf button.Parent Is TabPage Then Form.TabControl1.SelectedTab = button.Parent
+                 Dim page As Control = button.Parent
+                 Do Until page Is Nothing OrElse TypeOf page Is TabPage
+                     page = page.Parent
+                 Loop
+                 If page IsNot Nothing Then Form.TabControl1.SelectedTab = page
                  button.PerformClick()
              End Sub)
     End Sub
@@ -121,9 +130,20 @@ Public Class Program
 
     ''' <summary>A value read, or an action done, on the program's thread.</summary>
     Public Shared Function Ui(Of T)(value As Func(Of T)) As T
-        Dim result As IAsyncResult = invoker.BeginInvoke(value)
-        If Not result.AsyncWaitHandle.WaitOne(60000) Then Throw New TimeoutException("The program's thread doesn't answer.")
-        Return invoker.EndInvoke(result)
+        Dim result As T
+        Dim failure As Exception = Nothing
+        Dim done As New ManualResetEventSlim()
+        calls.Enqueue(Sub()
+                          Try
+                              result = value()
+                          Catch ex As Exception
+                              failure = ex
+                          End Try
+                          done.Set()
+                      End Sub)
+        If Not done.Wait(60000) Then Throw New TimeoutException("The program's thread doesn't answer.")
+        If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
+        Return result
     End Function
 
     Public Shared Sub OnUi(action As Action)
@@ -133,10 +153,10 @@ Public Class Program
            End Function)
     End Sub
 
-    Public Shared Function Sql(baza As String, text As String, Optional run As String = "") As DataTable
+    Public Shared Function Sql(baza As String, text As String, Optional value As String = "") As DataTable
         Using conn As New SQLiteConnection("Data Source=" & Path.Combine(Folder, baza & ".db"))
             Dim adapter As New SQLiteDataAdapter(text, conn)
-            adapter.SelectCommand.Parameters.AddWithValue("@run", run)
+            adapter.SelectCommand.Parameters.AddWithValue("@value", value)
             Dim table As New DataTable
             adapter.Fill(table)
             Return table

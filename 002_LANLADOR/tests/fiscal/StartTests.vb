@@ -50,6 +50,7 @@ Public Class StartTests
         Program.Raise("NotifyIcon1_MouseDoubleClick", New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0))
         Assert.True(Program.Ui(Function() Program.Form.ShowInTaskbar))
         Assert.False(Program.Form.NotifyIcon1.Visible)
+        Program.OnUi(Sub() Program.Form.TabControl1.SelectedTab = Program.Form.tabPodesavanja)
         Program.Raise("frmMain_KeyDown", New KeyEventArgs(Keys.Control Or Keys.T))
         Assert.True(Program.Form.chkTest.Visible)
         Program.Click("Button1")
