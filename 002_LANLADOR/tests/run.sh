@@ -14,6 +14,7 @@ cd fiscal/bin/Debug/net48
 # minutes, and a failed run is run once more.
 fiscal() {
     rm -f results.xml
+    pkill -f FiscalProcessor.exe || true
     MONO_IOMAP=all timeout 300 xvfb-run -a sh -c 'openbox & mono xunit.console.exe LANLADOR.Tests.dll -noappdomain -noshadow -xml results.xml' || true
     grep -Eq '<assembly .* total="[1-9][0-9]*" passed="[0-9]+" failed="0" skipped="0" time="[0-9.]+" errors="0"' results.xml
 }
