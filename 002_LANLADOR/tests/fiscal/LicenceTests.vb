@@ -11,13 +11,20 @@ Public Class LicenceTests
 
     ''' <summary>The Mac column of the registration requests, after the SQL given.</summary>
     Private Shared Function Zahtevi(Optional sql As String = "") As String()
-        Using conn As New MySqlConnection(Program.Sql("LANLADOR", "SELECT MySqlKonekcija FROM PodesavanjeAplikacije").Rows(0)(0))
+        Using conn As New MySqlConnection(modLANLADOR.mysqlKonekcioniString)
             conn.Open()
             If sql <> "" Then Call New MySqlCommand(sql, conn).ExecuteNonQuery()
             Dim table As New DataTable
             Call New MySqlDataAdapter("SELECT Mac FROM ZAHTEVI", conn).Fill(table)
             Return table.Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString()).ToArray()
         End Using
+    End Function
+
+    ''' <summary>A receipt's order file dropped into the export folder; returns its path.</summary>
+    Private Shared Function Drop() As String
+        Dim order As String = Path.Combine(Program.Run, "export", "r1.txt")
+        File.WriteAllText(order, ("#RACUN" & vbLf & OrderTests.Items).Replace("|", vbTab))
+        Return order
     End Function
 
     <Fact>
@@ -52,8 +59,7 @@ Public Class LicenceTests
     <Fact>
     Public Sub AnOrderIsRefusedWhileTheLicenceHasExpired()
         Program.Start()
-        Dim order As String = Path.Combine(Program.Run, "export", "r1.txt")
-        File.WriteAllText(order, ("#RACUN" & vbLf & OrderTests.Items).Replace("|", vbTab))
+        Dim order As String = Drop()
         Program.Wait(Function() Not File.Exists(order))
         Assert.Equal("Licenca je istekla.", Program.Ui(Function() Program.Form.lblLicencaStatus.Text))
         Assert.Contains("Licenca je istekla, molimo Vas da obnovite licencu kako bi nastavili sa korišćenjem programa.", Program.Log())
@@ -65,8 +71,7 @@ Public Class LicenceTests
     Public Sub AnOrderIsRefusedWhileTheClockIsBehindTheNewestReceipt()
         Program.Start()
         Program.Sql("AFLR", "INSERT INTO Racun (ID_Racuna, Datum) VALUES ('SUTRA', @value)", Date.Now.AddDays(1).ToString())
-        Dim order As String = Path.Combine(Program.Run, "export", "r1.txt")
-        File.WriteAllText(order, ("#RACUN" & vbLf & OrderTests.Items).Replace("|", vbTab))
+        Dim order As String = Drop()
         Program.Wait(Function() Program.Log().Contains("Datum na računaru nije ispravan, molimo Vas da postavite tačan datum. Greška: 5700."))
         Assert.False(File.Exists(order))
         Assert.DoesNotContain(Program.Log(), Function(m) m.StartsWith("Licenca je istekla"))

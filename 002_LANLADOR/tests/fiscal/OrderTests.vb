@@ -159,7 +159,7 @@ Cash|200|Card|100
                                podesavanje.btnOk.PerformClick()
                            End Sub
         Program.Raise("frmMain_KeyDown", New KeyEventArgs(Keys.Control Or Keys.P))
-        Assert.Equal({"9876", "True"}, Program.Sql("LANLADOR", "SELECT PinKod, automatskoUnosenjePinKoda FROM PodesavanjaProdavca").Rows(0).ItemArray.Select(Function(v) v.ToString()))
+        Assert.Equal({"9876", "True"}, Program.Values("LANLADOR", "SELECT PinKod, automatskoUnosenjePinKoda FROM PodesavanjaProdavca"))
         Assert.Equal("9876", modLANLADOR.PinKod)
         Assert.True(modLANLADOR.automatskiUnesiPinKod)
     End Sub

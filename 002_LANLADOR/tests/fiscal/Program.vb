@@ -163,6 +163,11 @@ Public Class Program
         End Using
     End Function
 
+    ''' <summary>The first row of a query, as text.</summary>
+    Public Shared Function Values(baza As String, text As String) As String()
+        Return Sql(baza, text).Rows(0).ItemArray.Select(Function(v) v.ToString()).ToArray()
+    End Function
+
     Public Shared Sub Wait(condition As Func(Of Boolean), Optional seconds As Integer = 60)
         Dim until As Date = Date.Now.AddSeconds(seconds)
         Do Until condition()

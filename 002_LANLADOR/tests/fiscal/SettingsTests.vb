@@ -7,10 +7,6 @@ Public Class SettingsTests
         Program.Start()
     End Sub
 
-    Private Shared Function Row(table As String, columns As String) As String()
-        Return Program.Sql("LANLADOR", "SELECT " & columns & " FROM " & table).Rows(0).ItemArray.Select(Function(v) v.ToString()).ToArray()
-    End Function
-
     <Fact>
     Public Sub ApplicationSettingsAreSavedAndReadAgainAtTheNextStart()
         Dim izlazna As String = Path.Combine(Program.Run, "export2")
@@ -19,7 +15,7 @@ Public Class SettingsTests
                          Program.Form.chkLPFR.Checked = True
                      End Sub)
         Program.Click("btnSnimiPodesavanjaAplikacije")
-        Assert.Equal({izlazna, "True"}, Row("PodesavanjeAplikacije", "IzlaznaPutanja, SamoLPFR"))
+        Assert.Equal({izlazna, "True"}, Program.Values("LANLADOR", "SELECT IzlaznaPutanja, SamoLPFR FROM PodesavanjeAplikacije"))
         Assert.Contains("Podešavanja su uspešno snimljena.", Program.Messages)
         Program.Restart()
         Assert.Equal(izlazna, Program.Find(Of TextBox)("txtIzlaznaPutanja").Text)
@@ -35,7 +31,7 @@ Public Class SettingsTests
                          Program.Find(Of TextBox)("txtVSDCAddress").Text = "http://127.0.0.1:17557/api/v3"
                      End Sub)
         Program.Click("btnProdavacPodesavanjaSnimi")
-        Assert.Equal({"NOVIPAC", "en-US", "http://127.0.0.1:17557/api/v3", "http://127.0.0.1:17555/api/v3"}, Row("PodesavanjaProdavca", "PAC, JEZIK, VPFR, LPFR"))
+        Assert.Equal({"NOVIPAC", "en-US", "http://127.0.0.1:17557/api/v3", "http://127.0.0.1:17555/api/v3"}, Program.Values("LANLADOR", "SELECT PAC, JEZIK, VPFR, LPFR FROM PodesavanjaProdavca"))
         Program.Restart()
         Assert.Equal("NOVIPAC", Program.Find(Of TextBox)("txtPAC").Text)
         Assert.Equal("NOVIPAC", modLANLADOR.PAC)
@@ -53,7 +49,7 @@ Public Class SettingsTests
                          Program.Form.chkCentriraj.Checked = True
                      End Sub)
         Program.Click("btnSnimiPodesavanjaStampe")
-        Assert.Equal({"57", "36", "DOCUMENT", "False", "True", "USB"}, Row("Stampa", "VelicinaStampe, BrojKaraktera, NacinStampe, PosaljiSlikuUmestoQR, CentrirajStampu, NacinPovezivanja"))
+        Assert.Equal({"57", "36", "DOCUMENT", "False", "True", "USB"}, Program.Values("LANLADOR", "SELECT VelicinaStampe, BrojKaraktera, NacinStampe, PosaljiSlikuUmestoQR, CentrirajStampu, NacinPovezivanja FROM Stampa"))
         Program.Restart()
         Assert.Equal("57", Program.Form.cmbVelicinaStampe.Text)
         Assert.Equal(("57", "36", "DOCUMENT", False), (modLANLADOR.SirinaStampe, modLANLADOR.BrojKaraktera, modLANLADOR.NacinStampe, modLANLADOR.PosaljiSlikuUmestoESC))
