@@ -18,7 +18,7 @@ Partial Public Class StampaDocument
         ' by this value on the next call.
         offsetA4 = 20
 
-        Dim StringFormatCentar As New StringFormat()
+        Dim StringFormatCentar As New StringFormat(StringFormatFlags.NoClip)
         StringFormatCentar.Alignment = StringAlignment.Center
         StringFormatCentar.LineAlignment = StringAlignment.Center
 
@@ -29,11 +29,11 @@ Partial Public Class StampaDocument
         ' 60 = 767. The separator lines under the totals and tax blocks end here.
         Dim ZavrsnaPozicijaPorez As Integer = e.PageSettings.PaperSize.Width - (offsetOpsteStampe + 35)
 
-        Dim StringFormatLevo As New StringFormat
+        Dim StringFormatLevo As New StringFormat(StringFormatFlags.NoClip)
         StringFormatLevo.Alignment = StringAlignment.Near
         StringFormatLevo.LineAlignment = StringAlignment.Near
 
-        Dim StringFormatDesno As New StringFormat()
+        Dim StringFormatDesno As New StringFormat(StringFormatFlags.NoClip)
         StringFormatDesno.Alignment = StringAlignment.Far
 
         Dim pena_1 As Pen = New Pen(Brushes.Black)
@@ -293,6 +293,7 @@ Partial Public Class StampaDocument
                 ' example, a 40-character name gives 1.43, which becomes 1 row, and a 50-character
                 ' name gives 1.79, which becomes 2 rows.
                 Dim Brojredova As Integer = zadnjiPoslatiRacun.Items(indArtikla).Name.Length / 28
+                If Brojredova < 1 Then Brojredova = 1
 
                 offset(ofsetKord * Brojredova, False)
 

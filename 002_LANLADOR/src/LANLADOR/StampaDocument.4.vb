@@ -14,7 +14,7 @@ Partial Public Class StampaDocument
         ' Every page restarts its vertical cursor here. This overwrites the 40 that the page-break
         ' branches store before they exit.
         offsetA4 = 20
-        Dim CentriranjeStringFormat As New StringFormat()
+        Dim CentriranjeStringFormat As New StringFormat(StringFormatFlags.NoClip)
         CentriranjeStringFormat.Alignment = StringAlignment.Center
         CentriranjeStringFormat.LineAlignment = StringAlignment.Center
 
@@ -23,11 +23,11 @@ Partial Public Class StampaDocument
         ' PaperSize is measured in hundredths of an inch. For A4 (827 wide), sirina is 827 - 60 =
         ' 767.
         Dim sirina As Integer = e.PageSettings.PaperSize.Width - (offsetPocetak + 35)
-        Dim NearStringFormat As New StringFormat()
+        Dim NearStringFormat As New StringFormat(StringFormatFlags.NoClip)
         NearStringFormat.Alignment = StringAlignment.Near
         NearStringFormat.LineAlignment = StringAlignment.Near
 
-        Dim FarStringFormat As New StringFormat()
+        Dim FarStringFormat As New StringFormat(StringFormatFlags.NoClip)
         FarStringFormat.Alignment = StringAlignment.Far
 
         Dim linijapen As New Pen(Brushes.Black)
@@ -372,6 +372,7 @@ Partial Public Class StampaDocument
                 ' For example, a 70-character name gives 2 and advances two row heights. A
                 ' 52-character name gives 1.49, which rounds to 1.
                 i4 = zadnjiPoslatiRacun.Items(indArtikla).Name.Length / 35
+                If i4 < 1 Then i4 = 1
                 offset((visina_reda) * i4, False)
                 ' The break test uses the page's height minus 50, as the page footer is placed from
                 ' PaperSize.Height (Mono gives no PrintableArea).

@@ -18,18 +18,18 @@ Partial Public Class StampaDocument
         offsetA4 = 40
         Dim isev As Integer
         Dim _offset As Integer
-        Dim format1 As New StringFormat()
+        Dim format1 As New StringFormat(StringFormatFlags.NoClip)
         format1.Alignment = StringAlignment.Center
         format1.LineAlignment = StringAlignment.Center
         Dim leftMargin As Integer = 25
         ' PaperSize.Width is in hundredths of an inch. For A4 that is 827, so rightMargin is 767.
         Dim rightMargin As Integer = e.PageSettings.PaperSize.Width - (leftMargin + 35)
 
-        Dim format2 As New StringFormat()
+        Dim format2 As New StringFormat(StringFormatFlags.NoClip)
         format2.Alignment = StringAlignment.Near
         format2.LineAlignment = StringAlignment.Near
 
-        Dim format3 As New StringFormat()
+        Dim format3 As New StringFormat(StringFormatFlags.NoClip)
         format3.Alignment = StringAlignment.Far
 
         Dim p As New Pen(Brushes.Black)

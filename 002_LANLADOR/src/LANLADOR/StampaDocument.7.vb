@@ -159,16 +159,16 @@ Partial Public Class StampaDocument
         Dim YY As Integer = 50
         Dim XX As Integer = 50
         Dim px As Integer = 20
-        Dim sj As New StringFormat()
+        Dim sj As New StringFormat(StringFormatFlags.NoClip)
         sj.Alignment = StringAlignment.Center
         sj.LineAlignment = StringAlignment.Center
 
 
-        Dim sl As New StringFormat()
+        Dim sl As New StringFormat(StringFormatFlags.NoClip)
         sl.Alignment = StringAlignment.Near
         sl.LineAlignment = StringAlignment.Near
 
-        Dim sd As New StringFormat()
+        Dim sd As New StringFormat(StringFormatFlags.NoClip)
         sd.Alignment = StringAlignment.Far
 
         ' Height depends on the remainder of the length mod 40, not on the full length. For 95

@@ -193,15 +193,15 @@ Partial Public Class StampaDocument
         Dim fontNaziva As Font = New Font("Monoid", 10, FontStyle.Bold, GraphicsUnit.Point)
         Dim fontUkupna As Font = New Font("Monoid", 9, FontStyle.Bold, GraphicsUnit.Point)
 
-        Dim centerStringFormat As New StringFormat()
+        Dim centerStringFormat As New StringFormat(StringFormatFlags.NoClip)
         centerStringFormat.Alignment = StringAlignment.Center
         centerStringFormat.LineAlignment = StringAlignment.Center
 
-        Dim leftTopStringFormat As New StringFormat()
+        Dim leftTopStringFormat As New StringFormat(StringFormatFlags.NoClip)
         leftTopStringFormat.Alignment = StringAlignment.Near
         leftTopStringFormat.LineAlignment = StringAlignment.Near
 
-        Dim rightStringFormat As New StringFormat()
+        Dim rightStringFormat As New StringFormat(StringFormatFlags.NoClip)
         rightStringFormat.Alignment = StringAlignment.Far
 
 
@@ -262,15 +262,15 @@ Partial Public Class StampaDocument
         Dim fontNaziva As Font = New Font("Consolas", 10, FontStyle.Regular, GraphicsUnit.Point)
         Dim fontUkupna As Font = New Font("Consolas", 9, FontStyle.Regular, GraphicsUnit.Point)
 
-        Dim centerStringFormat As New StringFormat()
+        Dim centerStringFormat As New StringFormat(StringFormatFlags.NoClip)
         centerStringFormat.Alignment = StringAlignment.Center
         centerStringFormat.LineAlignment = StringAlignment.Center
 
-        Dim leftTopStringFormat As New StringFormat()
+        Dim leftTopStringFormat As New StringFormat(StringFormatFlags.NoClip)
         leftTopStringFormat.Alignment = StringAlignment.Near
         leftTopStringFormat.LineAlignment = StringAlignment.Near
 
-        Dim rightStringFormat As New StringFormat()
+        Dim rightStringFormat As New StringFormat(StringFormatFlags.NoClip)
         rightStringFormat.Alignment = StringAlignment.Far
 
         Dim ukupanTekstZaStampu = racunNizOdDvaSloga(0).ToString.Replace(vbCrLf, "") + racunNizOdDvaSloga(1).ToString.Replace(vbCrLf, "")

@@ -37,6 +37,8 @@ Public Class PrintTests
         Dim text As String = Program.Pdf(Sub() Assert.Equal(".OK", Program.Order("#RACUN" & vbLf & OrderTests.Items)(0)))
         Assert.Contains("Prodavnica 1", text)
         Assert.Contains("Hleb", text)
+        Assert.Contains("Укупан износ:", text)
+        Assert.Contains("Уплаћено - Готовина:", text)
     End Sub
 
     <Fact>
@@ -50,10 +52,10 @@ Public Class PrintTests
     End Sub
 
     <Theory>
-    <InlineData("0")>
-    <InlineData("1")>
-    <InlineData("2")>
-    Public Sub EachA4LayoutPrintsTheInvoiceWithItsBuyerDeliveryAndLetterhead(tip As String)
+    <InlineData("0", "Kasir: Pera")>
+    <InlineData("1", "Kupac Petrovic")>
+    <InlineData("2", "Kupac Petrovic")>
+    Public Sub EachA4LayoutPrintsTheInvoiceWithItsBuyerDeliveryAndLetterhead(tip As String, kupac As String)
         Dim logo As String = modLANLADOR.ImageToBase64(New Bitmap(40, 20), Imaging.ImageFormat.Png)
         Program.Start("UPDATE Stampa SET LogoSlika = '" & logo & "', LogoA4 = '" & logo & "';")
         Dim order As String = "#A4STAMPA" & vbLf & tip & vbLf & "0" & vbLf &
@@ -63,10 +65,12 @@ Public Class PrintTests
             "#MEMORANDUM" & vbLf & "Memorandum prva" & vbLf & "M2" & vbLf & "M3" & vbLf & "M4" & vbLf & "M5" & vbLf & "M6" & vbLf &
             "#VALUTA" & vbLf & "15 dana" & vbLf & "#ZIRORACUNI" & vbLf & "160-1-11" & vbLf & "#POZIVNABROJ" & vbLf & "97-1024" & vbLf &
             "#RACUN" & vbLf & OrderTests.Items
-        ' Mono's libgdiplus leaves out text whose box is lower than its line, as most of these
-        ' are, so only the page itself is seen.
         Dim text As String = Program.Pdf(Sub() Assert.Equal(".OK", Program.Order(order)(0)))
         Assert.Equal(1, text.Count(Function(c) c = ChrW(12)))
+        Assert.Contains(kupac, text)
+        Assert.Contains("Esir broj: 1024", text)
+        ' Each item on a row of its own, however short its name.
+        Assert.Matches("(?m)^ *1 .*Hleb .*\n(.*\n)*? *2 .*Mleko ", text)
         Assert.Empty(Program.Messages)
     End Sub
 
