@@ -105,6 +105,7 @@ namespace LanladorRuntime {
       Monitor.Enter (StateListLock);
       this.Previous.Next = this.Next;
       this.Next.Previous = this.Previous;
+      if (StateList == this) StateList = this.Next;
       Monitor.Exit (StateListLock);
     } // .dtor
 
@@ -421,6 +422,8 @@ namespace LanladorRuntime {
         //  .NET exception catch & cleanup
         } catch (System.Exception e) {
 
+          // The default handler failing itself (as when the output is closed) ends the run.
+          if (c == DefaultExceptionHandlerValue) { if (ExitCode <= 0) ExitCode = 1; break; }
           if (DontFinalizeOnException) {
             Lanlador.DontFinalize = true;
             s.NextCont = DefaultExceptionHandlerValue;

@@ -42,6 +42,7 @@ argText = new Hashtable ();
 argText ["modulename"] = n;
 argText ["filename"] = fn;
 argText["basemaxstack"] = maxstack_min.ToString ();
+argText["maxtrace"] = maxTr.ToString ();
 stackTopType = "object";
 EmitTracing = maxTr >= 0;
 TraceFrame = "";
@@ -201,7 +202,7 @@ private void EmitTemplate (string templateName, params FlatArg[] args)
 {
 if (!templateFragments.ContainsKey (templateName)) {
     Location.Error ("Can't find template \"" + templateName + "\"");
-    EmitNote ("template \"" + templateName + "\"");
+    if (templateName != "comment") EmitNote ("template \"" + templateName + "\"");
     return;
     }
 

@@ -35,6 +35,11 @@ public class IlTests
         Assert.Contains(">>        @file \"p.lanlador\":1", r.Out);
         Assert.Contains("start cont", r.Out);
         Assert.EndsWith("traced\n", r.Out);
+        // The limit compiled in holds, as in the C#.
+        var limited = Lanlador.RunIl(Lanlador.Folder("\"traced\""), "/tr=4 p.lanlador", "/tr");
+        Assert.Contains(">> 4 ", limited.Out);
+        Assert.DoesNotContain(">> 5 ", limited.Out);
+        Assert.Contains("Blew the maximum trace count!", limited.Out);
     }
 
     [Fact]
@@ -56,5 +61,21 @@ public class IlTests
         Assert.Contains("key $(nokey) not found", r.Out);
         Assert.Contains("invalid use of $", r.Out);
         Assert.Contains("argument $5 not found", r.Out);
+    }
+
+    [Fact]
+    public void AMissingTemplateFileIsReported()
+    {
+        var r = Lanlador.Compile(Lanlador.Folder("1"), "/q /il /ilt=nothere.txt p.lanlador");
+        Assert.Equal(1, r.Code);
+        Assert.Contains("Can't find template \"toplevel\"", r.Out);
+    }
+
+    [Fact]
+    public void AnExceptionOutOfTheIlMainIsReportedAndExitsWithOne()
+    {
+        var r = Lanlador.RunIl(Lanlador.Folder("print(\"x\");\n5(1)"));
+        Assert.Equal(1, r.Code);
+        Assert.Contains("System.Exception: Failing CCall @file \"p.lanlador\":2", r.Out);
     }
 }

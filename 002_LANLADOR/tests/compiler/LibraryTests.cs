@@ -45,4 +45,26 @@ public class LibraryTests
             "def loop(i): if i < 5000 then loop(i + 1) else \"done\"; f(\"body\"); loop(0)"));
         Assert.Equal("body\nend of frame\ndone\n", r.Out);
     }
+
+    [Fact]
+    public void AProgramWithAThreadSafeReferenceEndsEveryTime()
+    {
+        var dir = Lanlador.Folder("def r1: threadSafeRef(100); r1.set(1); " +
+            "start(thread((x): { r1.set(r1.get() + x); print(string(r1.get())) }, 5)); \"main done\"");
+        Assert.Contains("main done", Lanlador.RunCs(dir).Out);
+        for (var i = 0; i < 10; i++)
+            Assert.Equal(0, Lanlador.Exec(dir, "timeout", "20 mono p.exe").Code);
+    }
+
+    [Fact]
+    public void AFailingDefaultHandlerEndsTheRun()
+    {
+        // atEnd frames collected at exit print to an output that is closed by then.
+        var dir = Lanlador.Folder("def f(x): { print(string(x)) atEnd print(\"frame gone\") }; " +
+            "f(1); f(2); f(3); f(4); f(5); f(6); \"end\"");
+        Assert.Equal(0, Lanlador.RunCs(dir).Code);
+        for (var i = 0; i < 10; i++)
+            Assert.Equal(0, Lanlador.Exec(dir, "timeout", "20 mono p.exe").Code);
+        Assert.Equal(1, Lanlador.Exec(dir, "bash", "-c \"timeout 20 mono p.exe | true; exit ${PIPESTATUS[0]}\"").Code);
+    }
 }
