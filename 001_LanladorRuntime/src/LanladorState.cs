@@ -101,13 +101,14 @@ namespace LanladorRuntime {
 
     } // .ctor
 
-    ~LanladorState () {
+    //  Takes this state off StateList; the list holds it until then.
+    public void Unlink () {
       Monitor.Enter (StateListLock);
       this.Previous.Next = this.Next;
       this.Next.Previous = this.Previous;
       if (StateList == this) StateList = this.Next;
       Monitor.Exit (StateListLock);
-    } // .dtor
+    } // .Unlink
 
     public void Display () {
 
@@ -658,8 +659,8 @@ namespace LanladorRuntime {
         return (arg);
       } else if ((kind == "int32") && (arg is long)) {
         try {
-          return ((int) (long) arg);
-        } catch(System.InvalidCastException) {
+          return (checked ((int) (long) arg));
+        } catch(System.OverflowException) {
           //  Failed to cast 64 bit integer to a 32 bit integer.  Tough luck.
           //  DROP TO BOTTOM on failure.
         } // Tough luck
@@ -686,6 +687,8 @@ namespace LanladorRuntime {
     
     public static long Intify (object v)
     {
+      if (v == null) return (0);   // nothing to convert
+
       try {
         return ((long) v);
       } catch (System.InvalidCastException) { }
@@ -736,16 +739,21 @@ namespace LanladorRuntime {
             total = (total * radix) + digit
                   - ((long) Char.GetNumericValue ('0'));
             
-          } else if ((i.AllMatched[0] >= 'a') &&
+          } else if ((radix == 16) &&
+              (i.AllMatched[0] >= 'a') &&
               (i.AllMatched[0] <= 'f')) {
             total = (total * radix) + i.AllMatched[0]
                   - ((long) 'a')
                   + 10;
             
-          } else {
+          } else if ((radix == 16) &&
+              (i.AllMatched[0] >= 'A') &&
+              (i.AllMatched[0] <= 'F')) {
             total = (total * radix) + i.AllMatched[0]
                   - ((long) 'A')
                   + 10;
+          } else {
+            break;   // the number ends at the first character that is no digit
           } // if digit
         } // while convert
 
@@ -769,7 +777,7 @@ namespace LanladorRuntime {
   //
     public static bool LessThan (object a, object b)
     {
-      return ((a is System.IComparable) &&
+      return ((a is System.IComparable) && (b != null) &&
               (a.GetType () == b.GetType ()) && 
               (((System.IComparable) a).CompareTo (
                       (System.IComparable) b) < 0));

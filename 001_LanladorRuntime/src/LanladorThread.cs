@@ -22,6 +22,7 @@ namespace LanladorRuntime {
     public void Start ()
     {
       Lanlador.CallContinuations (ThreadState);
+      ThreadState.Unlink ();   // the thread's state goes with it
     } // Start
   } // LanladorThread
 

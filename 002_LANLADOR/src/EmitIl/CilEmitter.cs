@@ -382,7 +382,7 @@ if (EmitTracing) EmitTemplate ("tracestartcatch1");
 EmitTemplate ("startcatch2");
 if (frags.Count > 0) {
     PreviousWhere = ((FlatAction)frags [0]).Where.ToString ();
-    argText["where"] = ThisWhere.CsEscape ();
+    argText["where"] = PreviousWhere.CsEscape ();
     if (EmitTracing) {
 	EmitTemplate ("tracewhere");
 	}

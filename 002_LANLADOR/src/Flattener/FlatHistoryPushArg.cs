@@ -16,7 +16,7 @@ public class FlatHistoryPushArg: FlatArg
    }
    public override void RenderXML(TextWriter outp)
    {
-      outp.Write( "<HistoryPush where=\"" + Id + "\">" );
+      outp.Write( "<HistoryPush where=\"" + Id + "\"/>" );
    }
 }
 

@@ -70,7 +70,8 @@ namespace IOManager
       string result = "";
       try
       {
-        result = (new FileInfo(fileName)).OpenText().ReadToEnd();
+        using (StreamReader reader = (new FileInfo(fileName)).OpenText())
+          result = reader.ReadToEnd();
       }
       catch (FileNotFoundException)
       {

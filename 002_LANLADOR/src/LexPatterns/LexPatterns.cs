@@ -285,7 +285,7 @@ namespace LexPatterns {
 			}
 		public override bool Match(ParserState s) {
 			int oldPos = s.Scanner.Cursor + MoveCount;
-			if(oldPos >= 0 && oldPos < s.Scanner.Tokens.Length) {
+			if(oldPos >= 0 && oldPos <= s.Scanner.Tokens.Length) {
 				s.Scanner.Cursor = oldPos;
 				return true;
 				}

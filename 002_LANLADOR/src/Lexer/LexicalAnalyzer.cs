@@ -231,7 +231,7 @@ namespace Lexer {
 					int thisLineCount = input.LineCount;
 					UpdateLineCount(input);
 					if (Verbose)
-						System.Console.WriteLine("WHITESPACE @ 0, line {1}-{2}", input.UsedName, thisLineCount, input.LineCount);
+						System.Console.WriteLine("WHITESPACE @ {0}, line {1}-{2}", input.UsedName, thisLineCount, input.LineCount);
 				} else if (input.Input ^ Utility.OpenerP) {
 					if (Verbose)
 						System.Console.WriteLine("OPEN: {0}", input.Input.AllMatched);
@@ -351,7 +351,7 @@ namespace Lexer {
 							}
 							if (input.Input ^ (Utility.EolP | Utility.WsP)[1])
 								UpdateLineCount(input);
-							else
+							else if (terminated)
 								break;
 							if (!(input.Input ^ Pattern.Is("\""))) {
 								if ( !terminated )
@@ -421,7 +421,7 @@ namespace Lexer {
 								try {
 									pref = (string)IncludePrefixes[i];
 									includeFile = new System.IO.FileInfo(pref + str).OpenText();
-								} catch (System.IO.FileNotFoundException) {
+								} catch (System.IO.IOException) {
 									includeFile = null;
 								}
 								if (includeFile != null)
@@ -429,8 +429,9 @@ namespace Lexer {
 							}
 							if (includeFile == null)
 								try {
+									pref = "";
 									includeFile = new System.IO.FileInfo(str).OpenText();
-								} catch (System.IO.FileNotFoundException) {
+								} catch (System.IO.IOException) {
 									includeFile = null;
 								}
 							if ( includeFile == null )
@@ -438,6 +439,7 @@ namespace Lexer {
 													 new Where.Location(input.UsedName, input.LineCount));
 							else {
 								LexicalToken included = Parse(includeFile, pref+str, template);
+								includeFile.Close();
 								if (included is LexGroup) {
 									if (phraseContents.Count > 0) {
 										contents.Add(new LexPhrase(phraseContents, included.Where));

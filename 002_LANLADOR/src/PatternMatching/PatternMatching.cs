@@ -394,8 +394,14 @@ namespace PatternMatching {
 		public override bool Match(MatchingInput m)
 		{
 			int matched;
-			for (matched = 0; matched < MaxCount && PatternToMatch.SafeMatch(m); matched++)
-    			{}
+			for (matched = 0; matched < MaxCount; matched++) {
+				int start = m.Pos;
+				if (!PatternToMatch.SafeMatch(m))
+					break;
+				// A match that takes nothing would match as often as asked
+				if (m.Pos == start)
+					return true;
+			}
 			return matched >= MinCount;
 		}
 	}

@@ -30,7 +30,7 @@ namespace Syntax
 
 		public override string PrettyPrintInline()
 		{
-			if (Expr3 is SynExceptionHandler)
+			if (Expr3 != null)
 			{
 				return SyntacticToken.PrintTokenInline(Expr1, XML.MakeArrayList(Expr2, Expr3), "", "{", ",", "}");
 			}

@@ -24,6 +24,8 @@ public class CompileTests
         Directory.CreateDirectory(Path.Combine(dir, "inc"));
         File.WriteAllText(Path.Combine(dir, "inc", "two.lanlador"), "def two: 2;");
         Assert.Equal(4, Lanlador.RunCs(dir, "/use=mine.lanlador /i=inc/ p.lanlador").Code);
+        // A prefix naming no folder is passed over.
+        Assert.Equal(4, Lanlador.RunCs(dir, "/use=mine.lanlador /i=nodir/;inc/ p.lanlador").Code);
 
         var withoutDefs = Lanlador.Compile(dir, "/q /use- /cs p.lanlador");
         Assert.Equal(1, withoutDefs.Code);

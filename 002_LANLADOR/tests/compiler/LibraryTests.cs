@@ -5,9 +5,10 @@ public class LibraryTests
     public void StringsConversionAndComparison()
     {
         var r = Lanlador.RunCs(Lanlador.Folder(
-            "print(string(int(\"0x1f\") + int(\" -12\"))); print(typeName(\"s\")); print(string(\"b\" < \"a\")); " +
+            "print(string(int(\"0x1f\") + int(\" -12\"))); print(string(int(\"12.5\") + int(\"0xFfg\"))); " +
+            "print(typeName(\"s\")); print(string(\"b\" < \"a\")); " +
             "print(\"čaj \\\"č\\\"\"); if 2 < 3 then \"yes\" else \"no\""));
-        Assert.Equal("19\nString\nFalse\nčaj \"č\"\nyes\n", r.Out);
+        Assert.Equal("19\n267\nString\nFalse\nčaj \"č\"\nyes\n", r.Out);
     }
 
     [Fact]

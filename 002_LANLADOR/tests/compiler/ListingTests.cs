@@ -63,5 +63,9 @@ public class ListingTests
         Assert.Contains("/use- don't read in builtin definitions", help.Out);
         Assert.Equal(0, help.Code);
         Assert.Equal(0, Lanlador.Compile(Lanlador.Folder("1"), "/q /cs p.lanlador").Code);
+        var unterminated = Lanlador.Compile(Lanlador.Folder("print(\"x\");\n\"end"), "/q /cs p.lanlador");
+        Assert.Contains("Missing \" at end of string/name", unterminated.Out);
+        Assert.Equal(1, unterminated.Code);
+        Assert.Contains("Misformed definition: NUMBER=5", Lanlador.Compile(Lanlador.Folder("def x 5"), "/q /cs p.lanlador").Out);
     }
 }
