@@ -54,14 +54,17 @@ Public Class PrinterUtil
         retvalue = retvalue.AddBytes(encoding.GetBytes(Racun.Remove(Racun.Length - 42)))
 
         Dim bmp As System.Drawing.Bitmap = Base64ToImage(qrcodee)
-        Dim g As Graphics = Graphics.FromImage(bmp)
+        Dim bmpResized As System.Drawing.Bitmap = New System.Drawing.Bitmap(bmp.Width + 10, bmp.Height)
+        Dim g As Graphics = Graphics.FromImage(bmpResized)
+        g.Clear(Color.White)
         g.DrawImage(bmp, 10, 0)
-
-        Dim bmpResized As System.Drawing.Bitmap = New System.Drawing.Bitmap(bmp.Width + 10, bmp.Height, g)
+        g.Dispose()
 
         'Convert image to Bytes
 
         Dim newImageByte As Byte() = ConvertImagetoBytes(bmpResized)
+        bmpResized.Dispose()
+        bmp.Dispose()
         retvalue = retvalue.AddBytes(eCentre)
         retvalue = retvalue.AddBytes(newImageByte)
         retvalue = retvalue.AddBytes(prnter.Alignment.Center)

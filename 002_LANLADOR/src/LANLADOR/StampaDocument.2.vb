@@ -158,7 +158,7 @@ Partial Public Class StampaDocument
         offsetA4 += ofsetKord
         e.Graphics.DrawString("Preduzeće: " & zadnjiVraceniRacunPFR.businessName, font_8, Brushes.Black, New Rectangle(offsetOpsteStampe, offsetA4, 485, Convert.ToInt32(ofsetKord)), StringFormatLevo)
         offsetA4 += ofsetKord
-        e.Graphics.DrawString("Mesto prodaje: " & zadnjiVraceniRacunPFR.address, font_8, Brushes.Black, New Rectangle(offsetOpsteStampe, offsetA4, 485, Convert.ToInt32(ofsetKord)), StringFormatLevo)
+        e.Graphics.DrawString("Mesto prodaje: " & zadnjiVraceniRacunPFR.locationName, font_8, Brushes.Black, New Rectangle(offsetOpsteStampe, offsetA4, 485, Convert.ToInt32(ofsetKord)), StringFormatLevo)
         offsetA4 += ofsetKord
         e.Graphics.DrawString("Adresa: " & zadnjiVraceniRacunPFR.address, font_8, Brushes.Black, New Rectangle(offsetOpsteStampe, offsetA4, 485, Convert.ToInt32(ofsetKord)), StringFormatLevo)
         offsetA4 += ofsetKord
@@ -191,7 +191,7 @@ Partial Public Class StampaDocument
 
         End If
 
-        If Not IsNothing(zadnjiPoslatiRacun.ReferentDocumentNumber) Then
+        If Not IsNothing(zadnjiPoslatiRacun.ReferentDocumentDT) Then
 
             offset(ofsetKord, False)
             e.Graphics.DrawString("Referentni datum: " & zadnjiPoslatiRacun.ReferentDocumentDT, font_8, Brushes.Black, New Rectangle(offsetOpsteStampe, offsetA4, 485, Convert.ToInt32(ofsetKord)), StringFormatLevo)
@@ -298,9 +298,10 @@ Partial Public Class StampaDocument
                 offset(ofsetKord * Brojredova, False)
 
                 ' When the cursor gets within 50 units of the printable height, the page ends.
-                ' indArtikla is left at the current item so the next call resumes from it.
+                ' indArtikla moves past the current item so the next call resumes after it.
                 If offsetA4 >= e.PageBounds.Height - 50 Then
 
+                    indArtikla = i + 1
                     e.HasMorePages = True
                     offsetA4 = 40
                     Exit Sub

@@ -231,7 +231,7 @@ Partial Public Class StampaDocument
         offsetA4 = offsetA4 + visina_reda
         e.Graphics.DrawString("Preduzeće: " + zadnjiVraceniRacunPFR.businessName, fnt12, Brushes.Black, New Rectangle(offsetPocetak, offsetA4, 485, visina_reda), NearStringFormat)
         offsetA4 = offsetA4 + visina_reda
-        e.Graphics.DrawString("Mesto prodaje: " + zadnjiVraceniRacunPFR.address, fnt12, Brushes.Black, New Rectangle(offsetPocetak, offsetA4, 485, visina_reda), NearStringFormat)
+        e.Graphics.DrawString("Mesto prodaje: " + zadnjiVraceniRacunPFR.locationName, fnt12, Brushes.Black, New Rectangle(offsetPocetak, offsetA4, 485, visina_reda), NearStringFormat)
         offsetA4 = offsetA4 + visina_reda
         e.Graphics.DrawString("Adresa: " + zadnjiVraceniRacunPFR.address, fnt12, Brushes.Black, New Rectangle(offsetPocetak, offsetA4, 485, visina_reda), NearStringFormat)
         offsetA4 = offsetA4 + visina_reda
@@ -310,7 +310,7 @@ Partial Public Class StampaDocument
             Dim startIndexStampe As Integer
             Dim oznaka As Double
 
-            ' Page breaks inside the item loop leave indArtikla at the index of the last row
+            ' Page breaks inside the item loop leave indArtikla at the index after the last row
             ' handled. The next call of this handler starts the loop from that index instead of
             ' from the first item.
             If indArtikla > 0 Then
@@ -377,6 +377,7 @@ Partial Public Class StampaDocument
                 ' The break test uses the page's height minus 50, as the page footer is placed from
                 ' PaperSize.Height (Mono gives no PrintableArea).
                 If offsetA4 >= e.PageBounds.Height - 50 Then
+                    indArtikla = i + 1
                     e.HasMorePages = True
                     offsetA4 = 40
                     Exit Sub

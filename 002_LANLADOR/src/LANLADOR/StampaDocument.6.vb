@@ -62,7 +62,7 @@ Partial Public Class StampaDocument
         offsetA4 += Visina
         e.Graphics.DrawString("Preduzeće: " & zadnjiVraceniRacunPFR.businessName, fontA4, Brushes.Black, New Rectangle(leftMargin, offsetA4, 485, Convert.ToInt32(Visina)), format2)
         offsetA4 += Visina
-        e.Graphics.DrawString("Mesto prodaje: " & zadnjiVraceniRacunPFR.address, fontA4, Brushes.Black, New Rectangle(leftMargin, offsetA4, 485, Convert.ToInt32(Visina)), format2)
+        e.Graphics.DrawString("Mesto prodaje: " & zadnjiVraceniRacunPFR.locationName, fontA4, Brushes.Black, New Rectangle(leftMargin, offsetA4, 485, Convert.ToInt32(Visina)), format2)
         offsetA4 += Visina
         e.Graphics.DrawString("Adresa: " & zadnjiVraceniRacunPFR.address, fontA4, Brushes.Black, New Rectangle(leftMargin, offsetA4, 485, Convert.ToInt32(Visina)), format2)
         offsetA4 += Visina
@@ -92,7 +92,7 @@ Partial Public Class StampaDocument
             e.Graphics.DrawString("Referentni broj: " & zadnjiPoslatiRacun.ReferentDocumentNumber, fontA4, Brushes.Black, New Rectangle(leftMargin, offsetA4, 485, Convert.ToInt32(Visina)), format2)
         End If
 
-        If IsNothing(zadnjiPoslatiRacun.ReferentDocumentNumber) = False Then
+        If IsNothing(zadnjiPoslatiRacun.ReferentDocumentDT) = False Then
             offset(Visina, False)
             e.Graphics.DrawString("Referentni datum: " & zadnjiPoslatiRacun.ReferentDocumentDT, fontA4, Brushes.Black, New Rectangle(leftMargin, offsetA4, 485, Convert.ToInt32(Visina)), format2)
         End If
@@ -174,8 +174,9 @@ Partial Public Class StampaDocument
                 offset(Visina * stampaR, False)
                 ' Page break inside the item table. offsetA4 is reset for the next page and the
                 ' loop is left before odstampaoArtikle is set, so the items continue from
-                ' indArtikla.
+                ' indArtikla, the item after this one.
                 If offsetA4 >= e.PageBounds.Height - 50 Then
+                    indArtikla = isev + 1
                     e.HasMorePages = True
                     offsetA4 = 40
 
@@ -199,11 +200,11 @@ Partial Public Class StampaDocument
             Dim width As Integer = 450
             Dim widthr As Integer = 320
 
-            ' Only the totals and payments are guarded against being printed twice across pages.
+            ' The totals, payments, tax table, counters and QR code are guarded against being
+            ' printed twice across pages.
             If odstampaoPorezIfooter = False Then
-                ' _offset is local. It holds this y only on the call that prints the totals, and
-                ' it stays 0 on any other call. The QR image is drawn at this y, beside the
-                ' totals.
+                ' _offset is local. It holds this y on the call that prints the totals. The QR
+                ' image is drawn at this y, beside the totals.
                 _offset = offsetA4
                 ' Labels run left-aligned from x 450. Amounts are right-aligned to x 770, which is
                 ' width plus widthr.
@@ -253,10 +254,7 @@ Partial Public Class StampaDocument
                     e.Graphics.DrawString(PrvaLinijaStampe(), fontA4Bold11, Brushes.Black, New Rectangle(180, offsetA4, 490, Convert.ToInt32(Visina + 5)), format1)
                     offset(Visina * 2, False)
                 End If
-            End If
 
-            ' The tax table and the fiscal counters below sit outside the odstampaoPorezIfooter
-            ' guard. They are drawn on every call that reaches this point.
             e.Graphics.DrawString("Oznaka", fontA4, Brushes.Black, New Rectangle(width, offsetA4, 245, Convert.ToInt32(Visina)), format2)
             e.Graphics.DrawString("Ime poreske stope", fontA4, Brushes.Black, New Rectangle(470, offsetA4, 220, Convert.ToInt32(Visina)), format1)
             e.Graphics.DrawString("Stopa", fontA4, Brushes.Black, New Rectangle(650, offsetA4, 60, Convert.ToInt32(Visina)), format1)
@@ -295,6 +293,7 @@ Partial Public Class StampaDocument
             'QR kod
             e.Graphics.DrawImage(qr, New Rectangle(leftMargin + 70, _offset, 160, 160))
             odstampaoPorezIfooter = True
+            End If
 
             ' Third break point. When it is taken, the footer and the HasMorePages = False below
             ' are left for the next call.

@@ -32,7 +32,7 @@ Partial Public Class StampaDocument
                 Next
             Next
         Next
-        Return "C"
+        Return 0
     End Function
 
     Private Function PrvaLinijaStampe() As String
@@ -171,12 +171,12 @@ Partial Public Class StampaDocument
         Dim sd As New StringFormat(StringFormatFlags.NoClip)
         sd.Alignment = StringAlignment.Far
 
-        ' Height depends on the remainder of the length mod 40, not on the full length. For 95
-        ' characters: 95 Mod 40 = 15, kontr = 300, bitmap height = 500.
-        Dim mod2 = tekst.Length Mod 40
+        ' Height comes from the number of 40-character lines. For 95 characters: 95 \ 40 = 2,
+        ' kontr = 40, bitmap height = 280.
+        Dim mod2 = tekst.Length \ 40
         Dim kontr = mod2 * px
 
-        Dim b As Bitmap = New Bitmap(325, kontr + 200)
+        Dim b As Bitmap = New Bitmap(325, kontr + 240)
         Dim g As Graphics = Graphics.FromImage(b)
         g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
         ' Remove fails if tekst has fewer than 42 characters; otherwise its last 42 characters are
@@ -185,7 +185,7 @@ Partial Public Class StampaDocument
         px += kontr
 
         ' The QR top sits 85 pixels above the running px, so it overlaps the bottom of the text
-        ' rectangle.
+        ' rectangle. The closing line below it ends at kontr + 240, the bitmap's height.
         g.DrawImage(qr, New Rectangle(10, px - 105, 300, 300))
         px += 200
 

@@ -1,8 +1,10 @@
 Namespace LANLADOR
 Public Class frmAzurirajBazu
 
-    Private Sub frmAzurirajBazu_Load(sender As Object, e As EventArgs) Handles Me.Load
-        ' The form closes only once AzurirajBazu returns normally.
+    Private Sub frmAzurirajBazu_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+        ' The update starts once the form is on screen with its waiting message painted. The form
+        ' closes only once AzurirajBazu returns normally.
+        Me.Refresh()
         AzurirajBazu()
         Me.Close()
     End Sub

@@ -19,6 +19,7 @@ Partial Public Class frmMain
 
     Dim esc As New escnet
     Dim VPFRiliLRPFR As Integer = 0
+    Dim FolderWatcherTec As System.IO.FileSystemWatcher
 
     Public Sub New()
         InitializeComponent()
@@ -59,7 +60,12 @@ Partial Public Class frmMain
         ' Settings must be loaded before the printer, folder, watcher and MySQL steps below, since
         ' they all read values filled in here.
         UcitavanjePodesavanja()
-        If lblVerzija.Text > Verzija Then frmAzurirajBazu.ShowDialog()
+        If lblVerzija.Text > Verzija Then
+            ' A new form each time, as its update starts when it is first shown.
+            Using azuriranje As New frmAzurirajBazu
+                azuriranje.ShowDialog()
+            End Using
+        End If
 
         If COMSTAMPA = True Then
             esc.IncijalizujStampac(ComPort, BaudRate)
@@ -70,7 +76,7 @@ Partial Public Class frmMain
         If Not importFolder = "" Then IO.Directory.CreateDirectory(importFolder)
         ' The export folder is cleared before the watcher starts, and the watcher only reacts to
         ' newly created files, so files left from an earlier run are never processed.
-        izbrisiFajlovePriPokretanju()
+        If Not exportFolder = "" Then izbrisiFajlovePriPokretanju()
         NadgledanjeFoldera()
         mysqlconn = New MySqlConnection(mysqlKonekcioniString)
         izlistajSveSertifikate()
@@ -92,6 +98,7 @@ Partial Public Class frmMain
                 Dim CertificateMain As String() = certificate.Subject.Split(New Char() {"="c})
                 txtCertificateName.Items.Add(CertificateMain(1).Replace(", SERIALNUMBER", ""))
             Next
+            store.Close()
             ' The saved certificate name is put back after the list is filled.
             txtCertificateName.Text = SertifikovanoIme
         Catch ex As Exception
@@ -238,15 +245,18 @@ From
         StampajLogo = tableStampa.Rows(0)("StampajLogo")
         CentrirajStampu = tableStampa.Rows(0)("CentrirajStampu")
         'učitavanje logoa
+        chkCentriraj.Checked = CentrirajStampu
         Try
-            ' If either logo is missing or is not valid base64, the rest of this block is skipped,
-            ' and that includes setting chkCentriraj.
+            ' A logo that is missing or is not valid base64 is left out; the thermal and the A4
+            ' logo are read apart.
             LogoProdavca = Base64ToImage(tableStampa.Rows(0)("LogoSlika"))
-            chkCentriraj.Checked = CentrirajStampu
             picBoxLogo.BackgroundImage = LogoProdavca
             lblRezolucijaTermal.Text = LogoProdavca.Width & " * " & LogoProdavca.Height
             logoProdavcaSirina = LogoProdavca.Width
             logoProdavcaVisina = LogoProdavca.Height
+        Catch ex As Exception
+        End Try
+        Try
             LogoA4 = Base64ToImage(tableStampa.Rows(0)("LogoA4"))
             picBoxLogoA4.BackgroundImage = LogoA4
             lblRezolucijaA4.Text = LogoA4.Width & " * " & LogoA4.Height
@@ -289,7 +299,8 @@ From
     End Sub
     Sub NadgledanjeFoldera()
         Dim File As String = exportFolder
-        Dim FolderWatcherTec As New System.IO.FileSystemWatcher
+        ' Held by the form, so the watcher lives as long as the program.
+        FolderWatcherTec = New System.IO.FileSystemWatcher
         FolderWatcherTec.Path = File
         ' Only file-name changes in the top folder raise events, because subdirectories are not
         ' watched by default.

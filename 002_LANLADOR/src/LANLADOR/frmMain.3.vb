@@ -160,12 +160,11 @@ Partial Public Class frmMain
                             For Each row As String In Lines
                                 Try
                                     row = row.Replace(Chr(10), "")
-                                    ' String.Replace swaps every occurrence of the two-character
-                                    ' prefix in the row, not only the leading one. A row shorter
-                                    ' than two characters throws in Substring and is dropped by
-                                    ' the empty Catch. One example is the empty piece left after a
-                                    ' final CR.
-                                    tekstPresekDnevni &= row.Replace(row.Substring(0, 2), VratisESCKomandu(row.Substring(0, 2))) & vbCrLf
+                                    ' Only the leading two-character prefix becomes its command. A
+                                    ' row shorter than two characters throws in Substring and is
+                                    ' dropped by the empty Catch. One example is the empty piece
+                                    ' left after a final CR.
+                                    tekstPresekDnevni &= VratisESCKomandu(row.Substring(0, 2)) & row.Substring(2) & vbCrLf
                                 Catch ex As Exception
 
                                 End Try
@@ -209,12 +208,11 @@ Partial Public Class frmMain
 
                         Dim Opcione = Red.Split(vbTab)
 
-                        ' With a buyer, the cost center field must also be present, even if empty:
-                        ' "#RACUN<TAB>123<TAB>" splits into three fields.
+                        ' A buyer may be followed by its cost center: "#RACUN<TAB>123<TAB>PJ1".
                         If Opcione.Count > 1 Then
 
                             invoiceRequest.BuyerId = Opcione(1)
-                            invoiceRequest.BuyerCostCenterId = Opcione(2)
+                            If Opcione.Count > 2 Then invoiceRequest.BuyerCostCenterId = Opcione(2)
 
                         End If
 
@@ -565,6 +563,8 @@ Partial Public Class frmMain
                                 PokaziToolTip("LANLADOR", "Referentni račun nije nađen u ESIR bazi! Greška: 5600", ToolTipIcon.Error, 5000)
 
                                 ZapisiOdgovorUFajlu(greska, Replace(FILENAME, ".txt", ".ERR"))
+                                objreader.Close()
+                                IzbrisiFajl(putanja)
                                 Exit Sub
                             End If
                         Catch ex As Exception
@@ -576,6 +576,8 @@ Partial Public Class frmMain
                             PokaziToolTip("LANLADOR", "Došlo je do greške prilikom čitanja iz ESIR baze! Greška: 5650", ToolTipIcon.Error, 5000)
 
                             ZapisiOdgovorUFajlu(greksa, Replace(FILENAME, ".txt", ".ERR"))
+                            objreader.Close()
+                            IzbrisiFajl(putanja)
                             Exit Sub
                         End Try
 
@@ -601,6 +603,7 @@ Partial Public Class frmMain
                         ' tag was read instead. Processing stops without sending.
                         If Operater.StartsWith("#") Then
                             MsgBox("POLJE OPERATER JE OBAVEZNO")
+                            objreader.Close()
                             Exit Sub
                         End If
 

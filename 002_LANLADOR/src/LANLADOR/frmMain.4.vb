@@ -166,26 +166,28 @@ Partial Public Class frmMain
         Return "0"
     End Function
     Private Sub PosaljiZahtev(ByVal invReq As InvoiceRequest, ByVal NazivFajla As String, ByVal PFRADRESA As String, ByVal VPRFiliLPFR As Integer)
-        ' A missing reference number only writes an ERR file and shows a tooltip. Nothing returns
-        ' here, so the request is still sent below.
+        ' A missing reference number writes an ERR file, shows a tooltip and drops the file; the
+        ' request is not sent.
         If (invReq.InvoiceType = InvoiceType.Copy) Then
-            If IsNothing(invoiceRequest.ReferentDocumentNumber) = False Then
-                If invoiceRequest.ReferentDocumentNumber = "" Then
-                    PokaziToolTip("LANLADOR", "Kopija računa mora imati referentni broj! Greška: 5100", ToolTipIcon.Error, 5000)
-                    Dim objekatFajla As New List(Of String)
-                    objekatFajla.Add("Kopija računa mora imati referentni broj! Greška: 5100")
-                    ZapisiOdgovorUFajlu(objekatFajla, Replace(NazivFajla, "txt", "ERR"))
-                End If
+            If IsNothing(invReq.ReferentDocumentNumber) OrElse invReq.ReferentDocumentNumber = "" Then
+                PokaziToolTip("LANLADOR", "Kopija računa mora imati referentni broj! Greška: 5100", ToolTipIcon.Error, 5000)
+                Dim objekatFajla As New List(Of String)
+                objekatFajla.Add("Kopija računa mora imati referentni broj! Greška: 5100")
+                ZapisiOdgovorUFajlu(objekatFajla, Replace(NazivFajla, "txt", "ERR"))
+                IzbrisiFajl(zadnjaPutanjaFajla)
+                Exit Sub
             End If
 
 
         ElseIf (invReq.TransactionType = TransactionType.Refund) Then
-            If invoiceRequest.ReferentDocumentNumber = "" Then
+            If invReq.ReferentDocumentNumber = "" Then
                 PokaziToolTip("LANLADOR", "Refundacija mora imati referentni broj! Greška: 5200", ToolTipIcon.Error, 5000)
                 Dim objekatFajla As New List(Of String)
                 objekatFajla.Add("Refundacija mora imati referentni broj! Greška: 5200")
 
                 ZapisiOdgovorUFajlu(objekatFajla, Replace(NazivFajla, "txt", "ERR"))
+                IzbrisiFajl(zadnjaPutanjaFajla)
+                Exit Sub
             End If
         End If
         ' rezimRadaVPFRLPFR set to True means LPFR mode. Unless only-LPFR is checked, each send
@@ -199,11 +201,13 @@ Partial Public Class frmMain
                 End If
             End If
         End If
+        Dim odgovorVPFR As String = Nothing
         Try
 
             If rezimRadaVPFRLPFR = False Then
                 Dim VSDCAC As New VSDCApiProxy(PFRADRESA & "/invoices", SertifikovanoIme, PAC, Jezik, 1)
-                PripremiTXTiStampu(VSDCAC.ExecuteRequest(invReq), NazivFajla, 0, invReq, PFRADRESA)
+                odgovorVPFR = VSDCAC.ExecuteRequest(invReq)
+                PripremiTXTiStampu(odgovorVPFR, NazivFajla, 0, invReq, PFRADRESA)
                 rezimRadaVPFRLPFR = False
             Else
                 PFRADRESA = LPFRAdresa
@@ -212,10 +216,10 @@ Partial Public Class frmMain
                 rezimRadaVPFRLPFR = True
             End If
         Catch ex As Exception
-            ' If the VPFR fails, the request is retried once on the LPFR, passing 1 so the result
-            ' is recorded as LPFR, and LPFR mode stays on. If the LPFR fails, or the VPFR fallback
-            ' fails, only the ERR file is written.
-            If VPFRiliLRPFR = 0 Then
+            ' If the VPFR can't be reached, the request is retried once on the LPFR, passing 1 so
+            ' the result is recorded as LPFR, and LPFR mode stays on. If the LPFR fails, the VPFR
+            ' fallback fails, or handling the VPFR's answer fails, only the ERR file is written.
+            If VPFRiliLRPFR = 0 AndAlso odgovorVPFR Is Nothing Then
                 Try
                     PFRADRESA = LPFRAdresa
                     Dim VSDCAC As New VSDCApiProxy(PFRADRESA & "/invoices", SertifikovanoIme, PAC, Jezik, 1)
@@ -260,6 +264,9 @@ Partial Public Class frmMain
             End If
         Catch ex As Exception
             PokaziToolTip("LANLADOR", "Greška prilikom deserijalizacije.", ToolTipIcon.Error, 5000)
+            ' A reply that isn't a receipt is answered as an error, like the processor's own.
+            racun.message = "Greška prilikom deserijalizacije."
+            racun.modelState = New List(Of ModelState)({New ModelState With {.[property] = "", .errors = New List(Of String)({ex.Message})}})
         End Try
 
         ' Any non-null message marks the reply as an error. Only a reply with no message goes on
@@ -294,8 +301,9 @@ Partial Public Class frmMain
                             If automatskiUnesiPinKod = True Then
                                 modLANLADOR.UNOS = modLANLADOR.PinKod
                             Else
-                                Dim frm As New frmPinKod
-                                frm.ShowDialog()
+                                Using frm As New frmPinKod
+                                    frm.ShowDialog()
+                                End Using
                             End If
 
                             If modLANLADOR.UNOS = "" Then
@@ -436,9 +444,9 @@ Partial Public Class frmMain
         System.IO.File.WriteAllLines(path & nazivFajla, odgovor)
 
         Try
-            ' If the move fails, the error is ignored and the priprema copy is deleted below
-            ' either way.
-            System.IO.File.Move(path & nazivFajla, importFolder + "/" + nazivFajla)
+            ' An earlier reply of the same name is replaced. If the move fails, the error is
+            ' ignored and the priprema copy is deleted below either way.
+            My.Computer.FileSystem.MoveFile(path & nazivFajla, importFolder + "/" + nazivFajla, True)
         Catch ex As Exception
 
         End Try

@@ -34,6 +34,7 @@ Partial Public Class frmMain
                 ' The chosen image is first fitted to the preview box. The fitted copy, not the
                 ' file, becomes LogoProdavca, so later resizing starts from it.
                 picBoxLogo.BackgroundImage = modLANLADOR.ScaleImage(objNovaSlika, picBoxLogo.Height, picBoxLogo.Width)
+                objNovaSlika.Dispose()
                 modLANLADOR.LogoProdavca = picBoxLogo.BackgroundImage
 
 
@@ -136,6 +137,7 @@ Partial Public Class frmMain
                 Dim objNovaSlika As Image
                 objNovaSlika = Image.FromFile(imenaSlike)
                 picBoxLogoA4.BackgroundImage = modLANLADOR.ScaleImage(objNovaSlika, picBoxLogo.Height, picBoxLogo.Width)
+                objNovaSlika.Dispose()
                 ' The fitted preview becomes LogoA4, the source for later A4 resizing.
                 modLANLADOR.LogoA4 = picBoxLogoA4.BackgroundImage
 
@@ -265,10 +267,11 @@ Partial Public Class frmMain
 
         If gridRacuni.SelectedRows.Count > 0 Then
             ' The QR column holds the code as a Base64 image, not as its URL. The URL is shown
-            ' separately from QRUrl.
-            picQR.Image = modLANLADOR.Base64ToImage(gridRacuni.SelectedRows(0).Cells("QR").Value)
-            lblURL.Text = gridRacuni.SelectedRows(0).Cells("QRUrl").Value
-            lblIzabraniRacun.Text = gridRacuni.SelectedRows(0).Cells("ID").Value
+            ' separately from QRUrl. The row entered is e.RowIndex; the selection still holds the
+            ' row left.
+            picQR.Image = modLANLADOR.Base64ToImage(gridRacuni.Rows(e.RowIndex).Cells("QR").Value)
+            lblURL.Text = gridRacuni.Rows(e.RowIndex).Cells("QRUrl").Value
+            lblIzabraniRacun.Text = gridRacuni.Rows(e.RowIndex).Cells("ID").Value
         End If
 
     End Sub

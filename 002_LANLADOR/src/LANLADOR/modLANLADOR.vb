@@ -394,7 +394,7 @@ Module modLANLADOR
             Dim tekstPoljeBroja As String = ""
             ' A BuyerId starting with "10:" only changes the label to the buyer's PIB. The value
             ' is printed unchanged either way.
-            If artikli.BuyerId.Substring(0, 3) = "10:" Then
+            If artikli.BuyerId.StartsWith("10:") Then
                 tekstZaWhile = "ПИБ купца:"
                 tekstPoljeBroja = artikli.BuyerId
             Else
@@ -407,7 +407,7 @@ Module modLANLADOR
             'Opciono polje kupca
             tekstZaWhile = "Опционо поље купца:"
             ' The optional buyer field prints only when BuyerId is also non-empty.
-            If artikli.BuyerId.Length > 0 Then sklopeniRacun &= tekstZaWhile & DesnoRavnanjeTekst(artikli.BuyerCostCenterId, tekstZaWhile.Length, 40) & vbNewLine
+            If Len(artikli.BuyerId) > 0 Then sklopeniRacun &= tekstZaWhile & DesnoRavnanjeTekst(artikli.BuyerCostCenterId, tekstZaWhile.Length, 40) & vbNewLine
         End If
 
         'ESIR broj
@@ -659,7 +659,7 @@ Module modLANLADOR
             'ID KUPCA
             tekstZaWhile = "ИД купца:"
             Dim tekstPoljeBroja As String = ""
-            If artikli.BuyerId.Substring(0, 3) = "10:" Then
+            If artikli.BuyerId.StartsWith("10:") Then
                 tekstZaWhile = "ПИБ купца:"
                 tekstPoljeBroja = artikli.BuyerId
             Else
@@ -671,7 +671,7 @@ Module modLANLADOR
         If Not IsNothing(artikli.BuyerCostCenterId) Then
             'Opciono polje kupca
             tekstZaWhile = "Опционо поље купца:"
-            If artikli.BuyerId.Length > 0 Then sklopeniRacun &= tekstZaWhile & DesnoRavnanjeTekst(artikli.BuyerCostCenterId, tekstZaWhile.Length, 36) & vbNewLine
+            If Len(artikli.BuyerId) > 0 Then sklopeniRacun &= tekstZaWhile & DesnoRavnanjeTekst(artikli.BuyerCostCenterId, tekstZaWhile.Length, 36) & vbNewLine
         End If
 
         'ESIR broj
@@ -965,6 +965,7 @@ Module modLANLADOR
             ' A4Stampanje start empty or at their default. Foreign keys are off while the table is
             ' dropped and recreated.
             Dim UpdateQuery As String = "PRAGMA foreign_keys = 0;
+BEGIN;
 
 CREATE TABLE sqlitestudio_temp_table AS SELECT *
                                           FROM Stampa;
@@ -1032,9 +1033,13 @@ INSERT INTO Stampa (
 
 DROP TABLE sqlitestudio_temp_table;
 
+COMMIT;
 PRAGMA foreign_keys = 1;"
             ' System.Data.SQLite runs every statement in this text in order. Each batch drops
-            ' sqlitestudio_temp_table at its end so the next batch can create it again.
+            ' sqlitestudio_temp_table at its end so the next batch can create it again. A batch is
+            ' one transaction: if a statement fails, the command is let go and closing the
+            ' connection rolls the batch back; the update stops, so the version stays and the next
+            ' start tries again.
             Dim cmd As SQLiteCommand
             cmd = New SQLiteCommand(UpdateQuery, con)
             Try
@@ -1042,11 +1047,14 @@ PRAGMA foreign_keys = 1;"
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
                 frmMain.PokaziToolTip("Greška prilikom ažuriranja", "Došlo je do greške priliko ažuriranja programa. Molimo Vas da prijavite grešku." & ex.Message, ToolTipIcon.Error, 5000)
+                cmd.Dispose()
+                Exit Sub
             Finally
                 con.Close()
             End Try
 
             UpdateQuery = "PRAGMA foreign_keys = 0;
+BEGIN;
 
 CREATE TABLE sqlitestudio_temp_table AS SELECT *
                                           FROM PodesavanjeAplikacije;
@@ -1087,6 +1095,7 @@ INSERT INTO PodesavanjeAplikacije (
 
 DROP TABLE sqlitestudio_temp_table;
 
+COMMIT;
 PRAGMA foreign_keys = 1;"
             cmd = New SQLiteCommand(UpdateQuery, con)
             Try
@@ -1094,11 +1103,14 @@ PRAGMA foreign_keys = 1;"
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
                 frmMain.PokaziToolTip("Greška prilikom ažuriranja", "Došlo je do greške priliko ažuriranja programa. Molimo Vas da prijavite grešku." & ex.Message, ToolTipIcon.Error, 5000)
+                cmd.Dispose()
+                Exit Sub
             Finally
                 con.Close()
             End Try
 
             UpdateQuery = "PRAGMA foreign_keys = 0;
+BEGIN;
 
 CREATE TABLE sqlitestudio_temp_table AS SELECT *
                                           FROM PodesavanjaProdavca;
@@ -1141,6 +1153,7 @@ INSERT INTO PodesavanjaProdavca (
                                   FROM sqlitestudio_temp_table;
 
 DROP TABLE sqlitestudio_temp_table;
+COMMIT;
 PRAGMA foreign_keys = 1;"
             cmd = New SQLiteCommand(UpdateQuery, con)
             Try
@@ -1148,11 +1161,14 @@ PRAGMA foreign_keys = 1;"
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
                 frmMain.PokaziToolTip("Greška prilikom ažuriranja", "Došlo je do greške priliko ažuriranja programa. Molimo Vas da prijavite grešku." & ex.Message, ToolTipIcon.Error, 5000)
+                cmd.Dispose()
+                Exit Sub
             Finally
                 con.Close()
             End Try
 
             UpdateQuery = "PRAGMA foreign_keys = 0;
+BEGIN;
 CREATE TABLE sqlitestudio_temp_table AS SELECT *
                                           FROM Racun;
 
@@ -1198,6 +1214,7 @@ INSERT INTO Racun (
 
 DROP TABLE sqlitestudio_temp_table;
 
+COMMIT;
 PRAGMA foreign_keys = 1;"
             ' The Racun table lives in the receipts database, so this step uses con1 rather than
             ' con.
@@ -1207,13 +1224,13 @@ PRAGMA foreign_keys = 1;"
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
                 frmMain.PokaziToolTip("Greška prilikom ažuriranja", "Došlo je do greške priliko ažuriranja programa. Molimo Vas da prijavite grešku." & ex.Message, ToolTipIcon.Error, 5000)
+                cmd.Dispose()
+                Exit Sub
             Finally
                 con1.Close()
             End Try
 
-            ' The version is written even if an earlier table step failed and showed its tooltip.
-            ' The comparison above will then not pass again for this version, so the migration
-            ' does not rerun.
+            ' The version is written only once every table step has succeeded.
             UpdateQuery = "UPDATE PodesavanjeAplikacije
 SET verzija = @verzija
 WHERE ID = 0"

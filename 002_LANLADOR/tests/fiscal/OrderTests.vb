@@ -39,6 +39,15 @@ Cash|200|Card|100
     End Sub
 
     <Theory>
+    <InlineData("")>
+    <InlineData("UPDATE Stampa SET BrojKaraktera = '36';")>
+    Public Sub AShortBuyerIdWithoutItsCostCenterIsPrinted(settings As String)
+        Program.Start(settings)
+        Assert.Equal(".OK", Program.Order("#RACUN|12" & vbLf & Items)(0))
+        Assert.Matches("ИД купца: +12\r\n", Program.Printed().Single())
+    End Sub
+
+    <Theory>
     <InlineData("#RACUN", "ПП")>
     <InlineData("#PREDRACUN", "ПП")>
     <InlineData("#KOPIJA|LANL1-LANL1-7|2026-12-01T10:00:00", "КП")>
@@ -81,6 +90,7 @@ Cash|200|Card|100
         Assert.Contains("Реф. број:", printed)
         Dim missing As String() = Program.Order("#RACUN" & vbLf & "#REFBROJ" & vbLf & "NONE-1" & vbLf & Items, "r3.txt")
         Assert.Equal({".ERR", "Referentni račun nije nađen u ESIR bazi!"}, missing)
+        Assert.False(File.Exists(Path.Combine(Program.Run, "orders", "r3.txt")))
     End Sub
 
     <Fact>
@@ -97,6 +107,10 @@ Cash|200|Card|100
         Dim reply As String() = Program.Order("#RACUN" & vbLf & "#OPERATER" & vbLf & "Pera" & vbLf & "#ARTIKLI" & vbLf & "#PLACANJA" & vbLf & "Cash|10")
         Assert.Equal({".ERR", "Zahtev nije ispravan.", "Property: Items", "2800 "}, reply)
         Assert.Empty(Program.Printed())
+        ' A reply that is no receipt.
+        Program.Start("UPDATE PodesavanjaProdavca SET LPFR = 'http://127.0.0.1:17555/api/v3/none';")
+        Assert.Equal({".ERR", "Greška prilikom deserijalizacije."}, Program.Order("#RACUN" & vbLf & Items).Take(2))
+        Assert.Empty(Program.Sql("AFLR", "SELECT * FROM Racun").Rows)
     End Sub
 
     <Fact>

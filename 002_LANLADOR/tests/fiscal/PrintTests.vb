@@ -74,6 +74,38 @@ Public Class PrintTests
         Assert.Empty(Program.Messages)
     End Sub
 
+    ''' <summary>
+    ''' 60 items on two pages. Mono prints the foot of a page below the PDF's page, so the rows drawn
+    ''' there can't be read: page one's rows run to Artikal58 (layout 0), 47 (1) and 42 (2).
+    ''' </summary>
+    <Theory>
+    <InlineData("0", 59)>
+    <InlineData("1", 48)>
+    <InlineData("2", 43)>
+    Public Sub TheNextPageGoesOnAfterTheLastItemOfThePageBefore(tip As String, prvi As Integer)
+        Dim text As String = Program.Pdf(Sub() Assert.Equal(".OK", Program.Order(A4Order(tip, 60))(0)))
+        Dim stranica As String = text.Split(ChrW(12))(1)
+        Assert.StartsWith("Artikal" & prvi & " ", stranica.Substring(stranica.IndexOf("Artikal")))
+        Assert.Contains("Artikal60 ", stranica)
+    End Sub
+
+    <Fact>
+    Public Sub TheTaxTableIsPrintedOnceWhenTheFooterGoesOnToAnotherPage()
+        Dim text As String = Program.Pdf(Sub() Program.Order(A4Order("0", 30)))
+        Assert.Equal(2, text.Count(Function(c) c = ChrW(12)))
+        For Each jednom In {"Oznaka", "PFR Vreme", "KRAJ FISKALNOG"}
+            Assert.Contains(jednom, text)
+            Assert.Equal(text.IndexOf(jednom), text.LastIndexOf(jednom))
+        Next
+    End Sub
+
+    Private Shared Function A4Order(tip As String, artikala As Integer) As String
+        Dim logo As String = modLANLADOR.ImageToBase64(New Bitmap(40, 20), Imaging.ImageFormat.Png)
+        Program.Start("UPDATE Stampa SET LogoSlika = '" & logo & "', LogoA4 = '" & logo & "';")
+        Return "#A4STAMPA" & vbLf & tip & vbLf & "0" & vbLf & "#RACUN" & vbLf & "#OPERATER" & vbLf & "Pera" & vbLf & "#IB" & vbLf & "1024" & vbLf & "#ARTIKLI" & vbLf &
+            String.Concat(Enumerable.Range(1, artikala).Select(Function(i) "86" & (100 + i) & "|Artikal" & i & "|kom|1|0|3|10.00|10.00" & vbLf)) & "#PLACANJA" & vbLf & "Cash|" & artikala * 10 & vbLf
+    End Function
+
     <Fact>
     Public Sub AnOfflinePrinterIsRetriedOrTheOrderAnsweredStampac()
         Program.Start("UPDATE Stampa SET NacinPovezivanja = 'COM', COM = '/dev/ttyLANLADOR';")

@@ -12,6 +12,9 @@ Public Class StartTests
         Assert.Equal("Status: LPFR", Program.Form.lblRadSa.Text)
         Assert.Equal("LPFR", File.ReadAllText(Path.Combine(Program.Import, "status.txt")))
         Assert.Contains("Ђ" & vbTab & "20", File.ReadAllText(Path.Combine(Program.Import, "stope.txt")))
+        ' With no export folder set the start goes on.
+        Program.Start("UPDATE PodesavanjeAplikacije SET IzlaznaPutanja = '';")
+        Assert.Equal("Status: LPFR", Program.Form.lblRadSa.Text)
     End Sub
 
     <Fact>
@@ -34,6 +37,13 @@ Public Class StartTests
         Assert.Equal("1.02", Program.Sql("LANLADOR", "SELECT Verzija FROM PodesavanjeAplikacije").Rows(0)(0))
         Assert.Equal("s", Program.Sql("LANLADOR", "SELECT A4Stampanje FROM Stampa").Rows(0)(0))
         Assert.Equal("PDF", Program.Sql("LANLADOR", "SELECT PosStampac FROM Stampa").Rows(0)(0))
+
+        ' A table step that fails leaves the table and the version as they were.
+        Program.Start("UPDATE PodesavanjeAplikacije SET Verzija = '1.01'; ALTER TABLE Stampa DROP COLUMN LogoA4;")
+        Assert.Equal({"1.01"}, Program.Values("LANLADOR", "SELECT Verzija FROM PodesavanjeAplikacije"))
+        Assert.Equal({"PDF"}, Program.Values("LANLADOR", "SELECT PosStampac FROM Stampa"))
+        Assert.Contains(Program.Messages, Function(m) m.Contains("no such column: LogoA4"))
+        Assert.False(File.Exists(Path.Combine(Program.Folder, "LANLADOR.db-journal")))
     End Sub
 
     <Fact>
