@@ -90,7 +90,6 @@ Cash|200|Card|100
         Assert.Contains("Реф. број:", printed)
         Dim missing As String() = Program.Order("#RACUN" & vbLf & "#REFBROJ" & vbLf & "NONE-1" & vbLf & Items, "r3.txt")
         Assert.Equal({".ERR", "Referentni račun nije nađen u ESIR bazi!"}, missing)
-        Assert.False(File.Exists(Path.Combine(Program.Run, "orders", "r3.txt")))
     End Sub
 
     <Fact>

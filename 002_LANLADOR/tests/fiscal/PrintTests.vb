@@ -69,6 +69,7 @@ Public Class PrintTests
         Assert.Equal(1, text.Count(Function(c) c = ChrW(12)))
         Assert.Contains(kupac, text)
         Assert.Contains("Esir broj: 1024", text)
+        Assert.Contains("Mesto prodaje: Prodavnica 1", text)
         ' Each item on a row of its own, however short its name.
         Assert.Matches("(?m)^ *1 .*Hleb .*\n(.*\n)*? *2 .*Mleko ", text)
         Assert.Empty(Program.Messages)
