@@ -124,9 +124,7 @@ Public Class PrinterUtil
         Dim ms As IO.MemoryStream = New IO.MemoryStream
         Dim binWriter As IO.BinaryWriter = New IO.BinaryWriter(ms)
 
-        ' ESC @ resets printer settings before the image is sent.
-        binWriter.Write(Chr(27))
-        binWriter.Write(Chr(64))
+        ' No ESC @ here: a reset would clear the alignment set just before the image.
         binWriter.Write(Chr(27))
         binWriter.Write(Chr(51))
         binWriter.Write(CByte(24))

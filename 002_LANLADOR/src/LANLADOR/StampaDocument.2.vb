@@ -288,11 +288,9 @@ Partial Public Class StampaDocument
                 ' amount is printed exactly as stored, without the n2 formatting.
                 e.Graphics.DrawString(If(CType(zadnjiPoslatiRacun.TransactionType, Integer?) = 1, "-", "") & zadnjiPoslatiRacun.Items(indArtikla).TotalAmount, font_8, Brushes.Black, New Rectangle(680, offsetA4, 100, Convert.ToInt32(ofsetKord)), StringFormatDesno)
 
-                ' "/" in Visual Basic divides as floating point, and assigning the result to
-                ' Integer rounds to the nearest value, with ties going to the even number. For
-                ' example, a 40-character name gives 1.43, which becomes 1 row, and a 50-character
-                ' name gives 1.79, which becomes 2 rows.
-                Dim Brojredova As Integer = zadnjiPoslatiRacun.Items(indArtikla).Name.Length / 28
+                ' A row holds 28 characters of the name, and a part row counts as a whole one. For
+                ' example, a 40-character name takes 2 rows.
+                Dim Brojredova As Integer = Math.Ceiling(zadnjiPoslatiRacun.Items(indArtikla).Name.Length / 28)
                 If Brojredova < 1 Then Brojredova = 1
 
                 offset(ofsetKord * Brojredova, False)

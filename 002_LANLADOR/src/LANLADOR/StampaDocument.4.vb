@@ -368,10 +368,10 @@ Partial Public Class StampaDocument
                 ' minus sign.
                 e.Graphics.DrawString((If(zadnjiPoslatiRacun.TransactionType = 1, "-", "")) & zadnjiPoslatiRacun.Items(indArtikla).TotalAmount, fnt12, Brushes.Black, New Rectangle(690, offsetA4, 100, visina_reda), FarStringFormat)
 
-                ' The row count comes from the name length divided by 35 and rounded to Integer.
-                ' For example, a 70-character name gives 2 and advances two row heights. A
-                ' 52-character name gives 1.49, which rounds to 1.
-                i4 = zadnjiPoslatiRacun.Items(indArtikla).Name.Length / 35
+                ' The row count comes from the name length divided by 35, a part row counting as
+                ' a whole one. For example, a 70-character name advances two row heights, and so
+                ' does a 36-character one.
+                i4 = Math.Ceiling(zadnjiPoslatiRacun.Items(indArtikla).Name.Length / 35)
                 If i4 < 1 Then i4 = 1
                 offset((visina_reda) * i4, False)
                 ' The break test uses the page's height minus 50, as the page footer is placed from

@@ -166,10 +166,9 @@ Partial Public Class StampaDocument
                 e.Graphics.DrawString(iznosPDV.ToString("n2", modLANLADOR.SrbijaStandardFormatBrojeva), fontA4, Brushes.Black, New Rectangle(610, offsetA4, 70, Convert.ToInt32(Visina)), format3)
                 ' Refund lines get a leading "-". TotalAmount itself is printed as it stands.
                 e.Graphics.DrawString(If(zadnjiPoslatiRacun.TransactionType = VSDCRequestSubmitter.Models.TransactionType.Refund, "-", "") & zadnjiPoslatiRacun.Items(indArtikla).TotalAmount, fontA4, Brushes.Black, New Rectangle(680, offsetA4, 100, Convert.ToInt32(Visina)), format3)
-                ' The Double result is rounded on assignment to Integer, with ties going to the
-                ' even number. 52 characters gives 1.49, so 1 row; 53 gives 1.51, so 2 rows. The
-                ' name cell itself is three lines tall.
-                stampaR = zadnjiPoslatiRacun.Items(indArtikla).Name.Length / 35 ' prelazi red
+                ' A row holds 35 characters of the name, and a part row counts as a whole one: 35
+                ' characters take 1 row, 36 take 2. The name cell itself is three lines tall.
+                stampaR = Math.Ceiling(zadnjiPoslatiRacun.Items(indArtikla).Name.Length / 35) ' prelazi red
                 If stampaR < 1 Then stampaR = 1
                 offset(Visina * stampaR, False)
                 ' Page break inside the item table. offsetA4 is reset for the next page and the

@@ -190,6 +190,7 @@ Partial Public Class StampaDocument
         px += 200
 
         g.DrawString("======== КРАЈ ФИСКАЛНОГ РАЧУНА =========", New Font("Consolas", 10.0, FontStyle.Bold, GraphicsUnit.Point), Brushes.Black, New Rectangle(0, px, 325, 20), sl)
+        g.Dispose()
 
         Return b
     End Function

@@ -60,7 +60,7 @@ Partial Public Class frmMain
         ' Settings must be loaded before the printer, folder, watcher and MySQL steps below, since
         ' they all read values filled in here.
         UcitavanjePodesavanja()
-        If lblVerzija.Text > Verzija Then
+        If Val(lblVerzija.Text) > Val(Verzija) Then
             ' A new form each time, as its update starts when it is first shown.
             Using azuriranje As New frmAzurirajBazu
                 azuriranje.ShowDialog()

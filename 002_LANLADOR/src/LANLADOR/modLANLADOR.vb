@@ -954,9 +954,10 @@ Module modLANLADOR
     End Function
 
     Public Sub AzurirajBazu()
-        ' The migration runs only when the version text on frmMain compares greater than the
-        ' stored Verzija. Otherwise nothing in either database changes.
-        If frmMain.lblVerzija.Text > Verzija Then
+        ' The migration runs only when the version on frmMain is a greater number than the stored
+        ' Verzija, which the table keeps as a number (10.00 is newer than 9.99). Otherwise nothing
+        ' in either database changes.
+        If Val(frmMain.lblVerzija.Text) > Val(Verzija) Then
             Dim con As New SQLiteConnection(("Data Source=" + (sqlLiteFajl + "; Integrated Security=true")))
             Dim con1 As New SQLiteConnection(("Data Source=" + (sqlLiteFajlRacuni + "; Integrated Security=true")))
 

@@ -70,11 +70,13 @@ Public Class LicenceTests
     <Fact>
     Public Sub AnOrderIsRefusedWhileTheClockIsBehindTheNewestReceipt()
         Program.Start()
-        Program.Sql("AFLR", "INSERT INTO Racun (ID_Racuna, Datum) VALUES ('SUTRA', @value)", Date.Now.AddDays(1).ToString())
+        ' The newest receipt counts, not the oldest.
+        Program.Sql("AFLR", "INSERT INTO Racun (ID_Racuna, Datum) VALUES ('JUCE', @value)", Date.Now.AddDays(-1).ToString("yyyy/MM/dd HH:mm:ss"))
+        Program.Sql("AFLR", "INSERT INTO Racun (ID_Racuna, Datum) VALUES ('SUTRA', @value)", Date.Now.AddDays(1).ToString("yyyy/MM/dd HH:mm:ss"))
         Dim order As String = Drop()
         Program.Wait(Function() Program.Log().Contains("Datum na računaru nije ispravan, molimo Vas da postavite tačan datum. Greška: 5700."))
         Assert.False(File.Exists(order))
         Assert.DoesNotContain(Program.Log(), Function(m) m.StartsWith("Licenca je istekla"))
-        Assert.Equal(1L, Program.Sql("AFLR", "SELECT COUNT(*) FROM Racun").Rows(0)(0))
+        Assert.Equal(2L, Program.Sql("AFLR", "SELECT COUNT(*) FROM Racun").Rows(0)(0))
     End Sub
 End Class

@@ -38,6 +38,16 @@ Public Class StartTests
         Assert.Equal("s", Program.Sql("LANLADOR", "SELECT A4Stampanje FROM Stampa").Rows(0)(0))
         Assert.Equal("PDF", Program.Sql("LANLADOR", "SELECT PosStampac FROM Stampa").Rows(0)(0))
 
+        ' Versions compare as the numbers the table keeps: 10.00 is newer than 9.99.
+        Program.Sql("LANLADOR", "UPDATE PodesavanjeAplikacije SET Verzija = '9.99'")
+        Program.OnUi(Sub() Program.Form.lblVerzija.Text = "10.00")
+        Try
+            Program.Restart()
+            Assert.Equal({"10"}, Program.Values("LANLADOR", "SELECT Verzija FROM PodesavanjeAplikacije"))
+        Finally
+            Program.OnUi(Sub() Program.Form.lblVerzija.Text = "1.02")
+        End Try
+
         ' A table step that fails leaves the table and the version as they were.
         Program.Start("UPDATE PodesavanjeAplikacije SET Verzija = '1.01'; ALTER TABLE Stampa DROP COLUMN LogoA4;")
         Assert.Equal({"1.01"}, Program.Values("LANLADOR", "SELECT Verzija FROM PodesavanjeAplikacije"))
