@@ -71,14 +71,13 @@ namespace LanladorRuntime {
   
     public override void  _0CCall (LanladorState s)
     {
-      if (!s.InThread) { // Tweak for: threads
+      if (!s.InThread) { // a thread's end prints nothing and sets no exit code
         if (Lanlador.DisplayDoneValue) {
    /** Print the termination value **/
           if (s.ContArg == null) {
             Console.WriteLine ("DONE = null");
           } else if (s.ContArg is string) {
-            Console.WriteLine ("DONE = (String) \"{1}\"", 
-                      s.ContArg.GetType (),
+            Console.WriteLine ("DONE = (String) \"{0}\"", 
                       Utilities.Utility.CsEscape ((string) s.ContArg));
           } else {
             Console.WriteLine ("DONE = ({0}) {1}", 

@@ -136,19 +136,19 @@ namespace LanladorRuntime {
         Console.WriteLine ("State Kind = Finalizer");
       } // if
       
-      LanladorFrame  P = this.Self;
-      long    Pnum = 1;
+      LanladorFrame  parent = this.Self;
+      long    parentNumber = 1;
       
-      while ((P != null) && (P != P._0Frame)) {
+      while ((parent != null) && (parent != parent._0Frame)) {
       
         Console.WriteLine ("");
-        if (Pnum > Lanlador.MaxParentTrace) {
+        if (parentNumber > Lanlador.MaxParentTrace) {
           Console.WriteLine ("more parents ...");
           break;
         }
-        P = P._0Frame;
-        Console.WriteLine ("Parent [{0}] = {1}", Pnum, P.ToString ());
-        Pnum += 1;
+        parent = parent._0Frame;
+        Console.WriteLine ("Parent [{0}] = {1}", parentNumber, parent.ToString ());
+        parentNumber += 1;
       } // while More parents
       
     } // .Display ()
@@ -207,7 +207,7 @@ namespace LanladorRuntime {
       history = (ArrayList) this.FunctionCallHistory.Clone ();
       this.FunctionCallHistory.Add (where);
     
-      return ((object) history);
+      return (history);
     } // PushHistory ()
 
     //  Pop the history list set (via .Clone ()) by .PushHistory ()  
@@ -435,7 +435,7 @@ namespace LanladorRuntime {
             if (s.ExceptionHandler == null) {
               s.ExceptionHandler = DefaultExceptionHandlerValue;
             }  // if (s.ExceptionHandler == null)
-          } // if AfDontFinalizeOnException
+          } // if DontFinalizeOnException
           
           s.ContArg = e;
           
@@ -608,8 +608,8 @@ namespace LanladorRuntime {
     } // SetFieldValue ()
 
       
-  /**  Field r & w checking: RHS case.  A bit too complicated for inlining
-  ***  where w` & `f` A-normalized.
+  /**  Checked field read (RHS) and write (LHS) of a frame; `w` is the
+  ***  location reported when the field is missing.
   **/
     public static object CheckedLocalGet (object frame, string name, string w)
     {
@@ -628,7 +628,7 @@ namespace LanladorRuntime {
         throw (new System.Exception ("Failing Property Access (rhs) " +
           "to " + Utilities.Utility.QuoteName (name) + " " + w));
       } // if it couldn't find the field
-    } // .
+    } // .CheckedLocalGet ()
 
     public static void  CheckedLocalSet (object frame, string name, 
                                                        object v, string w)
@@ -648,7 +648,7 @@ namespace LanladorRuntime {
         throw (new System.Exception ("Failing Property Access (lhs) " +
           "to " + Utilities.Utility.QuoteName (name) + " " + w));
       } // if it couldn't find the field
-    } // .
+    } // .CheckedLocalSet ()
 
     public static object CheckedValueType (string kind, object arg, string w)
     {
@@ -674,7 +674,7 @@ namespace LanladorRuntime {
       WriteArg ("actual value (" + TypeNameOf (arg) + ")", arg);
       throw (new System.Exception ("Failing Type Conversion to " + 
         kind + " " + w));    
-    } // .
+    } // .CheckedValueType ()
     
     
   /**  Intrinsic Functions **/
@@ -683,7 +683,7 @@ namespace LanladorRuntime {
     {
       MaxPrintCount += 1;
       return ((v != null) ? v.ToString () : "null");
-    } // .
+    } // .Stringify ()
     
     public static long Intify (object v)
     {
@@ -709,7 +709,7 @@ namespace LanladorRuntime {
         long    digit;
 
    // Ignore leading whitespace
-        if (i ^ (PatternMatching.Pattern.AnyOf (" \t"))[0]);
+        if (i ^ (PatternMatching.Pattern.AnyOf (" \t"))[0]) { }
         
    // Sign
         if (i ^ (PatternMatching.Pattern.AnyOf ("-_"))) {
@@ -723,7 +723,7 @@ namespace LanladorRuntime {
         } // if - sign
         
    // Ignore leading whitespace
-        if (i ^ (PatternMatching.Pattern.AnyOf (" \t"))[0]);
+        if (i ^ (PatternMatching.Pattern.AnyOf (" \t"))[0]) { }
 
    // Prefix
         if (i ^ (PatternMatching.Pattern.Is ("0x") |
@@ -736,8 +736,7 @@ namespace LanladorRuntime {
           digit = (long) Char.GetNumericValue (i.AllMatched[0]);
           if ((digit >= 0) &&
               (digit <= 9)) {
-            total = (total * radix) + digit
-                  - ((long) Char.GetNumericValue ('0'));
+            total = (total * radix) + digit;
             
           } else if ((radix == 16) &&
               (i.AllMatched[0] >= 'a') &&
@@ -779,8 +778,7 @@ namespace LanladorRuntime {
     {
       return ((a is System.IComparable) && (b != null) &&
               (a.GetType () == b.GetType ()) && 
-              (((System.IComparable) a).CompareTo (
-                      (System.IComparable) b) < 0));
+              (((System.IComparable) a).CompareTo (b) < 0));
     } // .LessThan
   
   // .Read
@@ -808,7 +806,7 @@ namespace LanladorRuntime {
       int     i;
       
       for (i = 0;  i < count;  i++) {
-        aflcontent [i] = (char) (((int) cscontent [i]) & 255);
+        aflcontent [i] = (char) cscontent [i];
       } // for convert next character
       
       return (new string (aflcontent));
@@ -825,7 +823,7 @@ namespace LanladorRuntime {
         
         //  Convert the LANLADOR string components into bytes
         for (i = 0;  i < r.Length;  i++) {
-          cscontent [i] = (byte) (((int) r[i]) & 255);
+          cscontent [i] = (byte) (r[i] & 255);
         } // for convert next character
         
         s.Write (cscontent, 0, r.Length);

@@ -66,7 +66,7 @@ namespace LanladorRuntime {
         // No freelist items; append to the list
         RefId = FreeThreadSafeRefList.Count;   // Next available slot
 
-        (FreeThreadSafeRefList).Add (-2);
+        FreeThreadSafeRefList.Add (-2);
           
       } // if freelist slot available
       
