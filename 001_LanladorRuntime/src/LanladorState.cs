@@ -701,7 +701,7 @@ namespace LanladorRuntime {
         //  Parse the string form: optional sign, optional 0x prefix
         //  and digits.
         string  s = v.ToString ();
-        PatternMatching.MatchingInput  i
+        PatternMatching.MatchingInput  input
                     = new PatternMatching.MatchingInput (s);
         bool    neg = false;
         int     radix = 10;
@@ -709,46 +709,46 @@ namespace LanladorRuntime {
         long    digit;
 
    // Ignore leading whitespace
-        if (i ^ (PatternMatching.Pattern.AnyOf (" \t"))[0]) { }
+        if (input ^ (PatternMatching.Pattern.AnyOf (" \t"))[0]) { }
         
    // Sign
-        if (i ^ (PatternMatching.Pattern.AnyOf ("-_"))) {
+        if (input ^ (PatternMatching.Pattern.AnyOf ("-_"))) {
         
           neg = true;
           
-        } else if (i ^ (PatternMatching.Pattern.Is ("+"))) {
+        } else if (input ^ (PatternMatching.Pattern.Is ("+"))) {
 
           neg = false;
 
         } // if - sign
         
    // Ignore leading whitespace
-        if (i ^ (PatternMatching.Pattern.AnyOf (" \t"))[0]) { }
+        if (input ^ (PatternMatching.Pattern.AnyOf (" \t"))[0]) { }
 
    // Prefix
-        if (i ^ (PatternMatching.Pattern.Is ("0x") |
+        if (input ^ (PatternMatching.Pattern.Is ("0x") |
                  PatternMatching.Pattern.Is ("0X") )) {
           radix = 16;
         } // If prefix
 
    // Convert a string of digits
-        while (i ^ (PatternMatching.Pattern.Move ())) {
-          digit = (long) Char.GetNumericValue (i.AllMatched[0]);
+        while (input ^ (PatternMatching.Pattern.Move ())) {
+          digit = (long) Char.GetNumericValue (input.AllMatched[0]);
           if ((digit >= 0) &&
               (digit <= 9)) {
             total = (total * radix) + digit;
             
           } else if ((radix == 16) &&
-              (i.AllMatched[0] >= 'a') &&
-              (i.AllMatched[0] <= 'f')) {
-            total = (total * radix) + i.AllMatched[0]
+              (input.AllMatched[0] >= 'a') &&
+              (input.AllMatched[0] <= 'f')) {
+            total = (total * radix) + input.AllMatched[0]
                   - ((long) 'a')
                   + 10;
             
           } else if ((radix == 16) &&
-              (i.AllMatched[0] >= 'A') &&
-              (i.AllMatched[0] <= 'F')) {
-            total = (total * radix) + i.AllMatched[0]
+              (input.AllMatched[0] >= 'A') &&
+              (input.AllMatched[0] <= 'F')) {
+            total = (total * radix) + input.AllMatched[0]
                   - ((long) 'A')
                   + 10;
           } else {
