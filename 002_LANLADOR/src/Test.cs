@@ -92,13 +92,11 @@ static string release = "a009";
 static string today = "22 October 2005";
 
 public static int Main(string[] args)
-{bool shh;
-
-    var args1 = new CommandLineInfo(args);
-    verboseOutputInfo = args1.IsYes("cmd", false);
-    shh = args1.IsYes("q", false);
-    ArrayList a = new ArrayList();
-    MatchingInput aArg = new MatchingInput(args1["a"]);
+{
+    var commandLine = new CommandLineInfo(args);
+    verboseOutputInfo = commandLine.IsYes("cmd", false);
+    ArrayList argumentFiles = new ArrayList();
+    MatchingInput aArg = new MatchingInput(commandLine["a"]);
     bool configFile = true;
 
     while(true) {
@@ -108,14 +106,14 @@ public static int Main(string[] args)
             configFile = false;
         } else {
             if(aArg["name"] == "lanlador.config") configFile = false;
-            a.Add(aArg["name"]);
+            argumentFiles.Add(aArg["name"]);
         }
     }
 
     // process default configuration options here
 
     if(configFile) try {
-        args1.MergeIn(new CommandLineInfo((new FileInfo("lanlador.config")).OpenText()));
+        commandLine.MergeIn(new CommandLineInfo((new FileInfo("lanlador.config")).OpenText()));
         if(verboseOutputInfo)
         Console.WriteLine("# Used config file \"lanlador.config\"");
     } catch(FileNotFoundException) {
@@ -123,9 +121,9 @@ public static int Main(string[] args)
         Console.WriteLine("# No config file \"lanlador.config\"");
     }
 
-    foreach (string aItem in a) try {
+    foreach (string aItem in argumentFiles) try {
 
-       args1.MergeIn(new CommandLineInfo((new FileInfo(aItem)).OpenText()));
+       commandLine.MergeIn(new CommandLineInfo((new FileInfo(aItem)).OpenText()));
 
         if(verboseOutputInfo)
         Console.WriteLine("# Used config file \"{0}\"", aItem);
@@ -136,9 +134,9 @@ public static int Main(string[] args)
 
     }
 
-    shh = args1.IsYes("q", false);
+    bool quiet = commandLine.IsYes("q", false);
 
-    if(!shh)
+    if(!quiet)
     Console.WriteLine("LANLADOR Compiler, release {0}, {1}, copyright (c) Alex Morgan",
         release, today);
 
@@ -152,10 +150,10 @@ public static int Main(string[] args)
                 & Pattern.Is(".")[0] & Pattern.NoneOf(".")[1] &
                 (Pattern.Is(".") & Pattern.NoneOf(".")[0] & Pattern.Is(".").Test())[0]).Save("base");
 
-    verboseOutputInfo = args1.IsYes("cmd", false);
-    if(verboseOutputInfo) args1.Display();
+    verboseOutputInfo = commandLine.IsYes("cmd", false);
+    if(verboseOutputInfo) commandLine.Display();
 
-    bool watch = args1.IsYes("w", false);
+    bool watch = commandLine.IsYes("w", false);
     if(watch) Console.WriteLine("OK (0)");
 
     LanladorIO.DefaultOutputName = "afltemp";
@@ -163,24 +161,24 @@ public static int Main(string[] args)
     defaultPath = "";
 
 
-    if(args1.IsYes("?", false)
-        || args1.IsYes("h", false)
-        || args1.IsYes("help", false)) {
+    if(commandLine.IsYes("?", false)
+        || commandLine.IsYes("h", false)
+        || commandLine.IsYes("help", false)) {
 
         DisplayHelp();
 
-        if(args1.TrailingValues == null
-            && args1.UnnamedValues.Length == 0) return 0;
+        if(commandLine.TrailingValues == null
+            && commandLine.UnnamedValues.Length == 0) return 0;
     }
 
 
-    if(args1.IsYes("p", false)) defaultPath = args1["p"];
+    if(commandLine.IsYes("p", false)) defaultPath = commandLine["p"];
 
 
     if(watch) Console.WriteLine("OK (1)");
     if(verboseOutputInfo) {
-        if(args1.UnnamedValues.Length == 0
-            && args1.TrailingValues == null)
+        if(commandLine.UnnamedValues.Length == 0
+            && commandLine.TrailingValues == null)
             Console.WriteLine("No LANLADOR input files: using standard input");
 
         if(defaultPath != "")
@@ -188,13 +186,13 @@ public static int Main(string[] args)
     }
 
     if(watch) Console.WriteLine("OK (2)");
-    LexicalAnalyzer aLexer = new LexicalAnalyzer(args1["k"], args1["i"]);
+    LexicalAnalyzer aLexer = new LexicalAnalyzer(commandLine["k"], commandLine["i"]);
     if(watch) Console.WriteLine("OK (3a)");
 
     LexGroup defsLexemes = null;
 
-    if(args1.IsYes("use", true)) {
-        string defsIn = args1["use"];
+    if(commandLine.IsYes("use", true)) {
+        string defsIn = commandLine["use"];
         if(defsIn == "+" || defsIn == "") defsIn = defaultPath + "afldefs2.lanlador";
         if(verboseOutputInfo) Console.WriteLine("Context input: file \"{0}\"", defsIn);
         TextReader aDefsSourceInput = LanladorIO.OpenForInput(defsIn);
@@ -212,28 +210,28 @@ public static int Main(string[] args)
     LexicalToken lexemes = null;
 
 
-    if(args1.UnnamedValues.Length > 0
-        || args1.TrailingValues != null) {
-        int numberOfInputs = args1.UnnamedValues.Length;
-        if(args1.TrailingValues != null)
-            numberOfInputs += args1.TrailingValues.Length;
+    if(commandLine.UnnamedValues.Length > 0
+        || commandLine.TrailingValues != null) {
+        int numberOfInputs = commandLine.UnnamedValues.Length;
+        if(commandLine.TrailingValues != null)
+            numberOfInputs += commandLine.TrailingValues.Length;
 
         string[] inputs = new string[numberOfInputs];
 
-        (args1.UnnamedValues).CopyTo(inputs, 0);
+        commandLine.UnnamedValues.CopyTo(inputs, 0);
 
-        if(args1.TrailingValues != null)
-            (args1.TrailingValues).CopyTo(inputs, args1.UnnamedValues.Length);
+        if(commandLine.TrailingValues != null)
+            commandLine.TrailingValues.CopyTo(inputs, commandLine.UnnamedValues.Length);
 
         if(numberOfInputs > 0) {
-            var input1 = new MatchingInput(inputs[0]);
+            var firstInput = new MatchingInput(inputs[0]);
 
-            //	**********  set default */
-            if(input1 ^ aDirectory & aFileTail) //	{ default for output */
-                LanladorIO.DefaultOutputName = input1["base"];
+            // the first input's base name is the default output name
+            if(firstInput ^ aDirectory & aFileTail)
+                LanladorIO.DefaultOutputName = firstInput["base"];
         }
 
-        if(args1.IsYes("cmd", false))
+        if(commandLine.IsYes("cmd", false))
             Console.WriteLine("Default output name = \"{0}\"", LanladorIO.DefaultOutputName);
 
         foreach (string aInput in inputs) {
@@ -278,9 +276,9 @@ public static int Main(string[] args)
 
     if(watch) Console.WriteLine("OK (4a)");
 
-    if(args1.IsYes("lex", false)) {
-        TextWriter lexOut = LanladorIO.MakeOutput(args1["lex"],
-            "_lex.txt", "Lexical", shh);
+    if(commandLine.IsYes("lex", false)) {
+        TextWriter lexOut = LanladorIO.MakeOutput(commandLine["lex"],
+            "_lex.txt", "Lexical", quiet);
         lexOut.WriteLine("# LANLADOR source lexical display:");
         lexemes.Display(0, lexOut);
         lexOut.Close();
@@ -289,11 +287,11 @@ public static int Main(string[] args)
     if(watch) Console.WriteLine("OK (5)");
 
     SynExpr parsedProgram = ParserInfo.Parse(lexemes,
-        args1["s"] + args1["rw"]);
+        commandLine["s"] + commandLine["rw"]);
 
-    if(args1.IsYes("ah", false)) {
-        TextWriter sourceOut = LanladorIO.MakeOutput(args1["ah"],
-            "_clean.lanlador", "LANLADOR", shh);
+    if(commandLine.IsYes("ah", false)) {
+        TextWriter sourceOut = LanladorIO.MakeOutput(commandLine["ah"],
+            "_clean.lanlador", "LANLADOR", quiet);
 
         sourceOut.WriteLine("# {0}:", LanladorIO.UsedOutputName);
         SyntacticToken.PrettyPrint(sourceOut, parsedProgram);
@@ -302,8 +300,8 @@ public static int Main(string[] args)
 
     if(watch) Console.WriteLine("OK (6a)");
 
-    if(args1.IsYes("rw", true))
-        parsedProgram = RewriterInfo.Parse(parsedProgram, args1["s"] + args1["rw"]);
+    if(commandLine.IsYes("rw", true))
+        parsedProgram = RewriterInfo.Parse(parsedProgram, commandLine["s"] + commandLine["rw"]);
 
     if(watch) Console.WriteLine("OK (6b)");
 
@@ -311,9 +309,9 @@ public static int Main(string[] args)
 
     if(watch) Console.WriteLine("OK (7)");
 
-    if(args1.IsYes("al", false)) {
-        TextWriter sourceOut = LanladorIO.MakeOutput(args1["al"],
-            "_raw.lanlador", "LANLADOR", shh);
+    if(commandLine.IsYes("al", false)) {
+        TextWriter sourceOut = LanladorIO.MakeOutput(commandLine["al"],
+            "_raw.lanlador", "LANLADOR", quiet);
         sourceOut.WriteLine("# {0}:", LanladorIO.UsedOutputName);
         SyntacticToken.PrettyPrint(sourceOut, parsedProgram);
         sourceOut.Close();
@@ -321,9 +319,9 @@ public static int Main(string[] args)
 
     if(watch) Console.WriteLine("OK (8)");
 
-    if(args1.IsYes("x", false)) {
-        TextWriter xmlOut = LanladorIO.MakeOutput(args1["x"],
-            ".xml", "Syntax XML", shh);
+    if(commandLine.IsYes("x", false)) {
+        TextWriter xmlOut = LanladorIO.MakeOutput(commandLine["x"],
+            ".xml", "Syntax XML", quiet);
         xmlOut.WriteLine("<!-- {0} -->", LanladorIO.UsedOutputName);
         parsedProgram.RenderXML(xmlOut, 0);
         xmlOut.Close();
@@ -335,11 +333,11 @@ public static int Main(string[] args)
 
     if(watch) Console.WriteLine("OK (11)");
 
-    FlatProgram flat = new FlatProgram(parsedProgram, args1["e"]);
+    FlatProgram flat = new FlatProgram(parsedProgram, commandLine["e"]);
 
-    if(args1.IsYes("flat", false)) {
-        TextWriter flatOut = LanladorIO.MakeOutput(args1["flat"],
-            "_flat.txt", "Flattened", shh);
+    if(commandLine.IsYes("flat", false)) {
+        TextWriter flatOut = LanladorIO.MakeOutput(commandLine["flat"],
+            "_flat.txt", "Flattened", quiet);
         flatOut.WriteLine("# {0}:", LanladorIO.UsedOutputName);
         flat.PrettyPrint(flatOut);
         flatOut.WriteLine("# the end");
@@ -350,61 +348,61 @@ public static int Main(string[] args)
 
     string ns = null;
 
-    if(args1.IsYes("n", false))
-        ns = args1["n"];
-    else if(args1.IsYes("il", false)) {
-        MatchingInput emitInput	= new MatchingInput(args1["il"]);
-        //	**********  set default */
-        if(emitInput ^ aDirectory & aFileTail) //	{ default for output */
+    if(commandLine.IsYes("n", false))
+        ns = commandLine["n"];
+    else if(commandLine.IsYes("il", false)) {
+        MatchingInput emitInput	= new MatchingInput(commandLine["il"]);
+        // the output's base name is the default namespace
+        if(emitInput ^ aDirectory & aFileTail)
             ns = emitInput["base"];
     }
 
-    if(ns == null && args1.IsYes("cs", false)) {
-        MatchingInput csInput = new MatchingInput(args1["cs"]);
-        //	**********  set default */
-        if(csInput ^ aDirectory & aFileTail) //	{ default for output */
+    if(ns == null && commandLine.IsYes("cs", false)) {
+        MatchingInput csInput = new MatchingInput(commandLine["cs"]);
+        // the output's base name is the default namespace
+        if(csInput ^ aDirectory & aFileTail)
             ns = csInput["base"];
     }
 
     if(ns == null) ns = LanladorIO.DefaultOutputName;
     int traceLimit = -1;
-    if(args1.IsYes("tr", false)) {
+    if(commandLine.IsYes("tr", false)) {
         try {
-            traceLimit = Convert.ToInt32(args1["tr"]);
+            traceLimit = Convert.ToInt32(commandLine["tr"]);
         } catch(FormatException) {
             traceLimit = int.MaxValue;
         }
     }
 
-    if(args1.IsYes("cs", false)) {
+    if(commandLine.IsYes("cs", false)) {
         // Now emit the low-level source code in C#
         string preamble = "";
         // set from command line... it's a file to include at top of prog
 
         // READ IN THE PRE FILE
 
-        if(args1.IsYes("pre", false)) {
+        if(commandLine.IsYes("pre", false)) {
             if(verboseOutputInfo)
-                Console.WriteLine("C# PREAMBLE INPUT: file \"{0}\"", args1["pre"]);
-            preamble = LanladorIO.ReadTextFile(args1["pre"]);
+                Console.WriteLine("C# PREAMBLE INPUT: file \"{0}\"", commandLine["pre"]);
+            preamble = LanladorIO.ReadTextFile(commandLine["pre"]);
         }
 
-        TextWriter csOut = LanladorIO.MakeOutput(args1["cs"],
-            ".cs", "C#", shh);
+        TextWriter csOut = LanladorIO.MakeOutput(commandLine["cs"],
+            ".cs", "C#", quiet);
 
         CsEmitter csEmitter = new CsEmitter(ns,
             LanladorIO.UsedOutputName,
-            flat.ProgramObjects, preamble, args1["e"],
+            flat.ProgramObjects, preamble, commandLine["e"],
             traceLimit);
 
         // after CsEmitter has been filled out, then it can be
         // post-processed. Below is a post-emitted file for adding
         // code -- mostly debugging aids (so far) -- to the end.
 
-        if(args1.IsYes("post", false)) {
+        if(commandLine.IsYes("post", false)) {
             if(verboseOutputInfo)
-                Console.WriteLine("C# POSTAMBLE INPUT: file \"{0}\"", args1["post"]);
-            csEmitter.SourceText += "\n" + LanladorIO.ReadTextFile(args1["post"]);
+                Console.WriteLine("C# POSTAMBLE INPUT: file \"{0}\"", commandLine["post"]);
+            csEmitter.SourceText += "\n" + LanladorIO.ReadTextFile(commandLine["post"]);
         }
 
         csOut.Write(csEmitter.SourceText);
@@ -413,15 +411,15 @@ public static int Main(string[] args)
 
     if(watch) Console.WriteLine("OK (13)");
 
-    if(args1.IsYes("il", false)) {
+    if(commandLine.IsYes("il", false)) {
         // Now emit the low-level source code in CIL
         string cilTemplate = "";
-        // set from command line... it's a file to include at top of prog
+        // set from command line... the template the CIL is filled into
 
         // READ IN THE CIL TEMPLATE FILE
 
-        if(args1.IsYes("ilt", true)) {
-            string cilFile = args1["ilt"];
+        if(commandLine.IsYes("ilt", true)) {
+            string cilFile = commandLine["ilt"];
             if(cilFile == "+" || cilFile == "")
                 cilFile = defaultPath + "afliltemplate.txt";
             if(verboseOutputInfo)
@@ -429,21 +427,21 @@ public static int Main(string[] args)
             cilTemplate = LanladorIO.ReadTextFile(cilFile);
         }
 
-        int msMax = 3, msMin = 5;
-        if(args1["msb"] ^ Pattern.AnyOf("0123456789")[1]
+        int maxStackBase = 3, maxStackMin = 5;
+        if(commandLine["msb"] ^ Pattern.AnyOf("0123456789")[1]
                 & Pattern.Pos(-1))
-            msMax = Convert.ToInt32(args1["msb"]);
-        if(args1["ms"] ^ Pattern.AnyOf("0123456789")[1]
+            maxStackBase = Convert.ToInt32(commandLine["msb"]);
+        if(commandLine["ms"] ^ Pattern.AnyOf("0123456789")[1]
                 & Pattern.Pos(-1))
-            msMin = Convert.ToInt32(args1["ms"]);
+            maxStackMin = Convert.ToInt32(commandLine["ms"]);
 
-        TextWriter ilOut = LanladorIO.MakeOutput(args1["il"],
-            ".il", "CIL assembler", shh);
+        TextWriter ilOut = LanladorIO.MakeOutput(commandLine["il"],
+            ".il", "CIL assembler", quiet);
 
         CilEmitter cilEmitter = new CilEmitter(ns,
             LanladorIO.UsedOutputName,
-            flat.ProgramObjects, cilTemplate, args1["e"],
-            traceLimit, msMax, msMin);
+            flat.ProgramObjects, cilTemplate, commandLine["e"],
+            traceLimit, maxStackBase, maxStackMin);
 
         ilOut.Write(cilEmitter.SourceText);
         ilOut.Close();
@@ -453,7 +451,7 @@ public static int Main(string[] args)
 
     // ****************************
 
-    if(args1.IsYes("exe", false)) {
+    if(commandLine.IsYes("exe", false)) {
     }
 
     if(watch) Console.WriteLine("OK (15)");
