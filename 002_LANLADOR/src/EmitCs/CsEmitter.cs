@@ -59,7 +59,7 @@ public CsEmitter (String n,
    EmitTracing = maxTr >= 0;
    TraceFrame = "";
    TraceCont = "";
-   MaxTrace = ((Int64) maxTr);
+   MaxTrace = maxTr;
    ThisWhere = "at the start";
    PreviousWhere = "at the start";
    

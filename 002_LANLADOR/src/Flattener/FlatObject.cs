@@ -57,9 +57,9 @@ public class FlatObject: FlatAction
 	    }
 	    else
 	    {
-	    int x = ((FlatBuiltInCall) action).ArgCount;
-	    if (x > MaxBuiltInArgCount)
-	       MaxBuiltInArgCount = x;
+	    int argCount = ((FlatBuiltInCall) action).ArgCount;
+	    if (argCount > MaxBuiltInArgCount)
+	       MaxBuiltInArgCount = argCount;
 	    if (!(FlatBase.UsedBuiltIns.ContainsKey(s)))
 	    {
 	       FlatBase.UsedBuiltIns[s] = "BIF" + FlatBase.UsedBuiltInCount.ToString();

@@ -15,18 +15,18 @@ namespace Keywords
 
 		static public void ResetKeywords(bool supportReserved)
 		{
-			KnownKeywords = new System.Collections.Hashtable();
+			KnownKeywords = new Hashtable();
 			SetFixedKeywords();
 			if (supportReserved)
 			{
 				SetStropableKeywords();
-				StropableKeywords = (System.Collections.Hashtable)KnownKeywords.Clone();
+				StropableKeywords = (Hashtable)KnownKeywords.Clone();
 			}
 			else
 			{
 				SetStropableKeywords();
-				StropableKeywords = (System.Collections.Hashtable)KnownKeywords.Clone();
-				KnownKeywords = new System.Collections.Hashtable();
+				StropableKeywords = (Hashtable)KnownKeywords.Clone();
+				KnownKeywords = new Hashtable();
 				SetFixedKeywords();
 			}
 		}

@@ -284,9 +284,9 @@ namespace LexPatterns {
 			MoveCount = n;
 			}
 		public override bool Match(ParserState s) {
-			int oldPos = s.Scanner.Cursor + MoveCount;
-			if(oldPos >= 0 && oldPos <= s.Scanner.Tokens.Length) {
-				s.Scanner.Cursor = oldPos;
+			int newPos = s.Scanner.Cursor + MoveCount;
+			if(newPos >= 0 && newPos <= s.Scanner.Tokens.Length) {
+				s.Scanner.Cursor = newPos;
 				return true;
 				}
 			else return false;

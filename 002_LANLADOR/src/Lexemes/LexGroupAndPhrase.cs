@@ -50,9 +50,9 @@ namespace Lexemes {
 		public void Embed(LexicalToken embedee) {
 			LexicalToken[] kids = new LexicalToken[Tokens.Length + 1];
 			Tokens.CopyTo(kids, 0);
-			ArrayList bland = new ArrayList();
-			bland.Add(embedee);
-			kids[Tokens.Length] = new LexPhrase(bland, embedee.Where);
+			ArrayList phraseTokens = new ArrayList();
+			phraseTokens.Add(embedee);
+			kids[Tokens.Length] = new LexPhrase(phraseTokens, embedee.Where);
 			Tokens = kids;
 			}
 		public override LexGroup MakeIntoGroup() {

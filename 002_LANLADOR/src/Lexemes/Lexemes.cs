@@ -150,7 +150,7 @@ public LexicalToken this[int i] {
 	get {
 		if(i >= 0 && i < Tokens.Length)
 			return Tokens[i];
-		return DummyToken;;
+		return DummyToken;
 	}
 }
 

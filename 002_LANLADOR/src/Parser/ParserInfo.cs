@@ -1,4 +1,5 @@
 using System;
+using System.Collections;
 using Where;
 using Lexemes;
 using Syntax;
@@ -10,7 +11,7 @@ namespace Parser
 {
 	public class ParserInfo
 	{
-		private System.Collections.Hashtable ParserOptions;
+		private Hashtable ParserOptions;
 
 		public ParserInfo (string opts)
 		{
@@ -26,9 +27,9 @@ namespace Parser
 			return p.ParseGroup (g.MakeIntoGroup (), s0);
 		}
 
-		private System.Collections.ArrayList MakeExprList (LexicalToken[] tokens, ParserState s)
+		private ArrayList MakeExprList (LexicalToken[] tokens, ParserState s)
 		{
-			System.Collections.ArrayList exprs = new System.Collections.ArrayList ();
+			ArrayList exprs = new ArrayList ();
 			LexPhrase e;
 
 			foreach (LexicalToken token in tokens) {
@@ -39,7 +40,7 @@ namespace Parser
 			return exprs;
 		}
 
-		private SynExpr MakeExprSequence (System.Collections.ArrayList exprs, Location w)
+		private SynExpr MakeExprSequence (ArrayList exprs, Location w)
 		{
 			if (exprs.Count == 0)
 				return new SynNil (w);
@@ -115,7 +116,7 @@ namespace Parser
 				methNameExpr = new SynName (indexerName, g.Where);
 			else
 				methNameExpr = new SynField (expr, indexerName, g.Where);
-			return new SynFnCall (indexerName, methNameExpr, (SynExpr)new SynTuple (MakeExprList (g.Tokens, s), g.Where), g.Where);
+			return new SynFnCall (indexerName, methNameExpr, new SynTuple (MakeExprList (g.Tokens, s), g.Where), g.Where);
 		}
 
 		private SynExpr ParsePrefixExpression (ParserState s)
@@ -139,7 +140,7 @@ namespace Parser
 					return new SynNil (w);
 				}
 				if (nd.AutoOperator)
-					return new SynFnCall (nd.Name, (SynExpr)new SynName (nd, w), (SynExpr)new SynNil (w), w);
+					return new SynFnCall (nd.Name, new SynName (nd, w), new SynNil (w), w);
 				return new SynName (nd, w);
 			} else if (s ^ LexPat.IsNumber ())
 				return new SynNumber (((LexNumber)s [0]).IntegerValue, w);
@@ -198,7 +199,7 @@ namespace Parser
 
 		private SynExpr ParseExpr (ParserState s)
 		{
-			System.Collections.ArrayList exprs = new System.Collections.ArrayList ();
+			ArrayList exprs = new ArrayList ();
 			do {
 				SynExpr result = ParsePrefixExpression (s);
 				bool wasBackedUp = false;
@@ -223,7 +224,7 @@ namespace Parser
 					} else if (s ^ LexPat.IsGroup (new string[]{"{"})) {
 						LexGroup g = (LexGroup)s [0];
 						string callName = result is SynName ? ((SynName)result).NameInfo.Name : null;
-						System.Collections.ArrayList argList = MakeExprList (g.Tokens, s);
+						ArrayList argList = MakeExprList (g.Tokens, s);
 						if (argList.Count == 0)
 							argList.Add (new SynNil (g.Where));
 						if (result is SynString) {
@@ -239,7 +240,7 @@ namespace Parser
 						}
 					} else if (s ^ LexPat.IsGroup (new string[]{"'{"})) {
 						LexGroup g = (LexGroup)s [0];
-						System.Collections.ArrayList argList = MakeExprList (g.Tokens, s);
+						ArrayList argList = MakeExprList (g.Tokens, s);
 						if (argList.Count == 0)
 							argList.Add (new SynNil (g.Where));
 						if (argList.Count == 1)
@@ -281,7 +282,7 @@ namespace Parser
 		{
 			NameDefinition op = op0;
 			NameDefinition selfOp = op.SelfDefinition;
-			System.Collections.ArrayList argList = new System.Collections.ArrayList ();
+			ArrayList argList = new ArrayList ();
 			Location w;
 			if (expr0 != null) {
 				if (op.LeftArg.IsThunk)
@@ -341,7 +342,7 @@ namespace Parser
 				}
 				return result;
 			}
-			return new SynFnCall (selfOp.Name, (SynExpr)new SynName (selfOp, w), (SynExpr)new SynTuple (argList, w), w);
+			return new SynFnCall (selfOp.Name, new SynName (selfOp, w), new SynTuple (argList, w), w);
 		}
 
 		public string[] ParseNameGroup (LexGroup t)
@@ -395,7 +396,7 @@ namespace Parser
 
 		private SynExpr ParseComplexString (LexComplexString t0, ParserState s0)
 		{
-			System.Collections.Hashtable envNew = new System.Collections.Hashtable ();
+			Hashtable envNew = new Hashtable ();
 			foreach (LexicalToken t in t0.Tokens) {
 				if (t is LexGroup) {
 					foreach (LexicalToken t1 in ((LexGroup)t).Tokens) {
@@ -405,9 +406,9 @@ namespace Parser
 					}
 				}
 			}
-			System.Collections.ArrayList defs = new System.Collections.ArrayList ();
-			System.Collections.ArrayList body = new System.Collections.ArrayList ();
-			SynFrame selfF = new SynFrame (new System.Collections.ArrayList (), null, null, t0.Where);
+			ArrayList defs = new ArrayList ();
+			ArrayList body = new ArrayList ();
+			SynFrame selfF = new SynFrame (new ArrayList (), null, null, t0.Where);
 			ParserState s = s0.CloneEnv ();
 			foreach (NameDefinition n in envNew.Values) {
 				s.Env [n.Name] = n;
@@ -417,12 +418,12 @@ namespace Parser
 				if (t is LexString)
 					item = new SynString (((LexString)t).TextValue, t.Where);
 				else if (t is LexGroup) {
-					System.Collections.ArrayList args = new System.Collections.ArrayList ();
+					ArrayList args = new ArrayList ();
 					foreach (LexicalToken token in ((LexGroup)t).Tokens) {
 						LexPhrase p = (LexPhrase)token;
 						if (p [0].IsKeyword ("def") && p.BaseName != null) {
 							defs.Add (ParseDef (s, p, args));
-							args = new System.Collections.ArrayList ();
+							args = new ArrayList ();
 						} else
 							args.Add (ParseExpr (new ParserState (s, p)));
 					}
@@ -441,18 +442,18 @@ namespace Parser
 
 		private SynExpr ParseGroup (LexGroup t0, ParserState s0)
 		{
-			System.Collections.Hashtable envNew = new System.Collections.Hashtable ();
+			Hashtable envNew = new Hashtable ();
 			foreach (LexPhrase t in t0.Tokens) {
 				if (t [0].IsKeyword ("def"))
 					GatherOneDef (envNew, t, s0);
 				else if (t [0].IsKeyword ("atEnd"))
 					t.Offset = 1;
 			}
-			System.Collections.ArrayList defs = new System.Collections.ArrayList ();
-			System.Collections.ArrayList body = new System.Collections.ArrayList ();
-			System.Collections.ArrayList bodyAtEnd = null;
+			ArrayList defs = new ArrayList ();
+			ArrayList body = new ArrayList ();
+			ArrayList bodyAtEnd = null;
 			ParserState restS = s0.CloneEnv ();
-			restS.Self = new SynFrame (new System.Collections.ArrayList (), null, null, t0.Where);
+			restS.Self = new SynFrame (new ArrayList (), null, null, t0.Where);
 			foreach (NameDefinition n in envNew.Values) {
 				restS.Env [n.Name] = n;
 			}
@@ -462,9 +463,9 @@ namespace Parser
 					bodyAtEnd.Add (ParseExpr (s));
 				else if (t [0].IsKeyword ("def") && t.BaseName != null) {
 					defs.Add (ParseDef (s, t, body));
-					body = new System.Collections.ArrayList ();
+					body = new ArrayList ();
 				} else if (t [0].IsKeyword ("atEnd")) {
-					bodyAtEnd = new System.Collections.ArrayList ();
+					bodyAtEnd = new ArrayList ();
 					if (t.Tokens.Length > 1)
 						bodyAtEnd.Add (ParseExpr (s));
 				} else
@@ -482,13 +483,13 @@ namespace Parser
 			return restS.Self;
 		}
 
-		private SynDef ParseDef (ParserState s0, LexPhrase phrase, System.Collections.ArrayList BodyPart)
+		private SynDef ParseDef (ParserState s0, LexPhrase phrase, ArrayList BodyPart)
 		{
 			SynExpr body;
 			bool bodyStarts = false;
-			System.Collections.ArrayList bindings = new System.Collections.ArrayList ();
+			ArrayList bindings = new ArrayList ();
 			ParserState s = new ParserState (s0, phrase);
-			s.Env = (System.Collections.Hashtable)s0.Env.Clone ();
+			s.Env = (Hashtable)s0.Env.Clone ();
 			if (phrase.IsOp) {
 				if (phrase.Names [0].LeftArg.ArgName != null && phrase.Names [0].LeftArg.ArgName != "*")
 					Location.Error ("def operator arg name must be * or absent, but it's " + Utility.QuoteName (phrase.Names [0].LeftArg.ArgName), phrase.Where);
@@ -506,7 +507,7 @@ namespace Parser
 			}
 			if (s ^ LexPat.IsGroup (new string[]{ "[", "'[" })) {
 				LexGroup indexParams = (LexGroup)s [0];
-				System.Collections.ArrayList names = new System.Collections.ArrayList ();
+				ArrayList names = new ArrayList ();
 				foreach (LexicalToken token in indexParams.Tokens) {
 					LexPhrase param = (LexPhrase)token;
 					if (param.Tokens.Length == 1 && param.Tokens [0] is LexName) {
@@ -545,7 +546,7 @@ namespace Parser
 					body = new SynNil (s.Where ());
 				else
 					body = ParseExpr (s);
-				System.Collections.ArrayList l = new System.Collections.ArrayList ();
+				ArrayList l = new ArrayList ();
 				l.Add (body);
 				body = new SynTuple (l, s.Where ());
 				body = new SynBuiltInCall ("new void class [.module aflruntime.netmodule]LanladorRuntime.LanladorRefValue(object)", body, body.Where);
@@ -578,7 +579,7 @@ namespace Parser
 				}
 			}
 			if (BodyPart.Count > 0) {
-				System.Collections.ArrayList l = (System.Collections.ArrayList)BodyPart.Clone ();
+				ArrayList l = (ArrayList)BodyPart.Clone ();
 				l.Add (body);
 				body = MakeExprSequence (l, s.Origin);
 			}
@@ -587,10 +588,10 @@ namespace Parser
 
 		public SynExpr WrapInReturnFrom (SynExpr expr)
 		{
-			return new SynFnCall ("returnFrom", (SynExpr)new SynBuiltInCall ("new void class [.module aflruntime.netmodule]LanladorRuntime.LanladorReturnFrom0()", new SynNil (expr.Where), expr.Where), (SynExpr)new SynFunction ("returnFrom(arg)", expr, expr.Where), expr.Where);
+			return new SynFnCall ("returnFrom", new SynBuiltInCall ("new void class [.module aflruntime.netmodule]LanladorRuntime.LanladorReturnFrom0()", new SynNil (expr.Where), expr.Where), new SynFunction ("returnFrom(arg)", expr, expr.Where), expr.Where);
 		}
 
-		public void GatherOneDef (System.Collections.Hashtable names, LexPhrase phrase, ParserState s0)
+		public void GatherOneDef (Hashtable names, LexPhrase phrase, ParserState s0)
 		{
 			ParserState s = new ParserState (s0, phrase);
 			if (!(s ^ LexPat.IsKeyword ("def")))
@@ -603,7 +604,7 @@ namespace Parser
 				string nameOpName = null;
 				bool startPrefixOp = declStart.Precedence < 0;
 				bool endInfixOp = false;
-				System.Collections.ArrayList newOps = new System.Collections.ArrayList ();
+				ArrayList newOps = new ArrayList ();
 				string opName;
 				NamePart nc;
 				NameDefinition opDef;

@@ -1,4 +1,3 @@
-using PatternMatching;
 using System.Collections;
 
 namespace PatternMatching {
@@ -93,8 +92,8 @@ namespace PatternMatching {
 					oldestBackup = ((SavedPos)s).Pos;
 
 			while (inputData != null && newPos > Offset+Buffer.Length) {
-				char[] count = new char[ReadSize];
-				int actual = inputData.Read(count, 0, ReadSize);
+				char[] chunk = new char[ReadSize];
+				int actual = inputData.Read(chunk, 0, ReadSize);
 				if (actual == 0) {
 					inputData = null;
 					break;
@@ -103,7 +102,7 @@ namespace PatternMatching {
 					Buffer = Buffer.Substring(oldestBackup - Offset);
 					Offset = oldestBackup;
 				}
-				Buffer += new string(count, 0, actual);
+				Buffer += new string(chunk, 0, actual);
 			}
 			if (newPos <= Offset+Buffer.Length)
 				return newPos;
@@ -113,12 +112,12 @@ namespace PatternMatching {
 		public string Substring(int startOffset, int length)
 		{
 			int start = startOffset;
-			int b = length;
+			int size = length;
 			if (start < Offset)
 				start = Offset;
-			if (start+b > Offset+Buffer.Length)
-				b = GetInputTo(start+b) - start;
-			return Buffer.Substring(start - Offset, b);
+			if (start+size > Offset+Buffer.Length)
+				size = GetInputTo(start+size) - start;
+			return Buffer.Substring(start - Offset, size);
 		}
 
 		public string Substring(int startOffset)

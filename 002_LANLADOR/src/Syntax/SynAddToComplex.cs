@@ -2,7 +2,7 @@ using System.IO;
 
 namespace Syntax
 {
-	using XML = Utilities.Utility;
+	using Utility = Utilities.Utility;
 
 	public class SynAddToComplex : SynExpr
 	{
@@ -25,9 +25,9 @@ namespace Syntax
 
 		public override void RenderXML(TextWriter outp, int indent)
 		{
-			XML.PrintWithIndent(outp, indent, "<SynAddToComplexString>");
+			Utility.PrintWithIndent(outp, indent, "<SynAddToComplexString>");
 			Expr.RenderXML(outp, indent + 1);
-			XML.PrintWithIndent(outp, indent, "</SynAddToComplexString>");
+			Utility.PrintWithIndent(outp, indent, "</SynAddToComplexString>");
 		}
 	}
 }

@@ -2,7 +2,7 @@ using System.IO;
 
 namespace Syntax
 {
-	using XML = Utilities.Utility;
+	using Utility = Utilities.Utility;
 
 	public class SynCont : SynExpr
 	{
@@ -20,19 +20,19 @@ namespace Syntax
 
 		public override string PrettyPrintInline()
 		{
-			return SyntacticToken.PrintTokenInline(Expr, "'{" + (ArgName == null ? "" : XML.QuoteName(ArgName)) + "}: ", "");
+			return SyntacticToken.PrintTokenInline(Expr, "'{" + (ArgName == null ? "" : Utility.QuoteName(ArgName)) + "}: ", "");
 		}
 
 		public override void PrettyPrint(TextWriter outp, int actualIndent, int effectiveIndent, bool HaveHanging, bool HaveNesting, string s1, string s2)
 		{
-			SyntacticToken.PrintToken(outp, Expr, actualIndent, effectiveIndent, HaveHanging, HaveNesting, s1 + "'{" + (ArgName == null ? "" : XML.QuoteName(ArgName)) + "}: ", s2);
+			SyntacticToken.PrintToken(outp, Expr, actualIndent, effectiveIndent, HaveHanging, HaveNesting, s1 + "'{" + (ArgName == null ? "" : Utility.QuoteName(ArgName)) + "}: ", s2);
 		}
 
 		public override void RenderXML(TextWriter outp, int indent)
 		{
-			XML.PrintWithIndent(outp, indent, "<SynCont" + (ArgName == null ? "" : " arg=\"" + XML.XMLEscape(ArgName) + "\"") + (Name == null ? "" : " name=\"" + XML.XMLEscape(Name) + "\"") + ">");
+			Utility.PrintWithIndent(outp, indent, "<SynCont" + (ArgName == null ? "" : " arg=\"" + Utility.XMLEscape(ArgName) + "\"") + (Name == null ? "" : " name=\"" + Utility.XMLEscape(Name) + "\"") + ">");
 			Expr.RenderXML(outp, indent + 1);
-			XML.PrintWithIndent(outp, indent, "</SynCont>");
+			Utility.PrintWithIndent(outp, indent, "</SynCont>");
 		}
 	}
 }

@@ -2,7 +2,7 @@ using System.IO;
 
 namespace Syntax
 {
-	using XML = Utilities.Utility;
+	using Utility = Utilities.Utility;
 
 	public class SynContArg : SynExpr
 	{
@@ -18,7 +18,7 @@ namespace Syntax
 
 		public override void RenderXML(TextWriter outp, int indent)
 		{
-			XML.PrintWithIndent(outp, indent, "<ContArg/>");
+			Utility.PrintWithIndent(outp, indent, "<ContArg/>");
 		}
 	}
 }

@@ -2,7 +2,7 @@ using System.IO;
 
 namespace Syntax
 {
-	using XML = Utilities.Utility;
+	using Utility = Utilities.Utility;
 
 	public class SynExceptionHandler : SynExpr
 	{
@@ -41,7 +41,7 @@ namespace Syntax
 		{
 			if (Expr == null)
 			{
-				XML.PrintWithIndent(outp, actualIndent, s1 + "'exceptionHandler" + s2);
+				Utility.PrintWithIndent(outp, actualIndent, s1 + "'exceptionHandler" + s2);
 			}
 			else
 			{
@@ -54,12 +54,12 @@ namespace Syntax
 		{
 			if (Expr == null)
 			{
-				XML.PrintWithIndent(outp, indent, "<SynExceptionHandler/>");
+				Utility.PrintWithIndent(outp, indent, "<SynExceptionHandler/>");
 				return;
 			}
-			XML.PrintWithIndent(outp, indent, "<SynExceptionHandler>");
+			Utility.PrintWithIndent(outp, indent, "<SynExceptionHandler>");
 			Expr.RenderXML(outp, indent + 1);
-			XML.PrintWithIndent(outp, indent, "</SynExceptionHandler>");
+			Utility.PrintWithIndent(outp, indent, "</SynExceptionHandler>");
 		}
 	}
 }

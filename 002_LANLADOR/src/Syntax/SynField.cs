@@ -2,7 +2,7 @@ using System.IO;
 
 namespace Syntax
 {
-	using XML = Utilities.Utility;
+	using Utility = Utilities.Utility;
 
 	public class SynField : SynExpr
 	{
@@ -19,20 +19,20 @@ namespace Syntax
 		public override string PrettyPrintInline()
 		{
 			bool spacer = (Expr is SynCatch || Expr is SynFunction);
-			return SyntacticToken.PrintTokenInline(Expr, (spacer ? "(" : ""), (spacer ? ") " : "") + "." + XML.QuoteName(Name));
+			return SyntacticToken.PrintTokenInline(Expr, (spacer ? "(" : ""), (spacer ? ") " : "") + "." + Utility.QuoteName(Name));
 		}
 
 		public override void PrettyPrint(TextWriter outp, int actualIndent, int effectiveIndent, bool HaveHanging, bool HaveNesting, string s1, string s2)
 		{
 			bool spacer = (Expr is SynCatch || Expr is SynFunction);
-			SyntacticToken.PrintToken(outp, Expr, actualIndent, effectiveIndent, HaveHanging, HaveNesting, s1 + (spacer ? "(" : ""), (spacer ? ") " : "") + "." + XML.QuoteName(Name) + s2);
+			SyntacticToken.PrintToken(outp, Expr, actualIndent, effectiveIndent, HaveHanging, HaveNesting, s1 + (spacer ? "(" : ""), (spacer ? ") " : "") + "." + Utility.QuoteName(Name) + s2);
 		}
 
 		public override void RenderXML(TextWriter outp, int indent)
 		{
-			XML.PrintWithIndent(outp, indent, "<SynField name=\"" + XML.XMLEscape(Name) + "\">");
+			Utility.PrintWithIndent(outp, indent, "<SynField name=\"" + Utility.XMLEscape(Name) + "\">");
 			Expr.RenderXML(outp, indent + 1);
-			XML.PrintWithIndent(outp, indent, "</SynField>");
+			Utility.PrintWithIndent(outp, indent, "</SynField>");
 		}
 	}
 }

@@ -2,7 +2,7 @@ using System.IO;
 
 namespace Syntax
 {
-	using XML = Utilities.Utility;
+	using Utility = Utilities.Utility;
 
 	public class SynFnCall : SynExpr
 	{
@@ -32,13 +32,13 @@ namespace Syntax
 		{
 			if (Expr3 != null)
 			{
-				return SyntacticToken.PrintTokenInline(Expr1, XML.MakeArrayList(Expr2, Expr3), "", "{", ",", "}");
+				return SyntacticToken.PrintTokenInline(Expr1, Utility.MakeArrayList(Expr2, Expr3), "", "{", ",", "}");
 			}
 			else if (Expr2 is SynTuple)
 			{
-				return SyntacticToken.PrintTokenInline(Expr1, XML.MakeArrayList(((SynTuple)Expr2).Exprs), "", "(", ",", ")");
+				return SyntacticToken.PrintTokenInline(Expr1, Utility.MakeArrayList(((SynTuple)Expr2).Exprs), "", "(", ",", ")");
 			}
-			return SyntacticToken.PrintTokenInline(Expr1, XML.MakeArrayList(Expr2), "", "{", ",", "}");
+			return SyntacticToken.PrintTokenInline(Expr1, Utility.MakeArrayList(Expr2), "", "{", ",", "}");
 		}
 
 		public override void PrettyPrint(TextWriter outp, int actualIndent, int effectiveIndent, bool HaveHanging, bool HaveNesting, string s1, string s2)
@@ -46,15 +46,15 @@ namespace Syntax
 			bool spacer = (Expr1 is SynCatch) || (Expr1 is SynFunction);
 			if (Expr3 != null)
 			{
-				SyntacticToken.PrintToken(outp, Expr1, XML.MakeArrayList(Expr2, Expr3), actualIndent, effectiveIndent, HaveHanging, HaveNesting, s1 + (spacer ? "(" : ""), (spacer ? ") " : "") + "{", ",", "}" + s2);
+				SyntacticToken.PrintToken(outp, Expr1, Utility.MakeArrayList(Expr2, Expr3), actualIndent, effectiveIndent, HaveHanging, HaveNesting, s1 + (spacer ? "(" : ""), (spacer ? ") " : "") + "{", ",", "}" + s2);
 			}
 			else if (Expr2 is SynTuple)
 			{
-				SyntacticToken.PrintToken(outp, Expr1, XML.MakeArrayList(((SynTuple)Expr2).Exprs), actualIndent, effectiveIndent, HaveHanging, HaveNesting, s1 + (spacer ? "(" : ""), (spacer ? ") " : "") + "(", ",", ")" + s2);
+				SyntacticToken.PrintToken(outp, Expr1, Utility.MakeArrayList(((SynTuple)Expr2).Exprs), actualIndent, effectiveIndent, HaveHanging, HaveNesting, s1 + (spacer ? "(" : ""), (spacer ? ") " : "") + "(", ",", ")" + s2);
 			}
 			else
 			{
-				SyntacticToken.PrintToken(outp, Expr1, XML.MakeArrayList(Expr2), actualIndent, effectiveIndent, HaveHanging, HaveNesting, s1 + (spacer ? "(" : ""), (spacer ? ") " : "") + "{", ",", "}" + s2);
+				SyntacticToken.PrintToken(outp, Expr1, Utility.MakeArrayList(Expr2), actualIndent, effectiveIndent, HaveHanging, HaveNesting, s1 + (spacer ? "(" : ""), (spacer ? ") " : "") + "{", ",", "}" + s2);
 			}
 		}
 
@@ -62,11 +62,11 @@ namespace Syntax
 		{
 			if (Name != null)
 			{
-				XML.PrintWithIndent(outp, indent, "<SynFnCall name=\"" + XML.XMLEscape(Name) + "\">");
+				Utility.PrintWithIndent(outp, indent, "<SynFnCall name=\"" + Utility.XMLEscape(Name) + "\">");
 			}
 			else
 			{
-				XML.PrintWithIndent(outp, indent, "<SynFnCall>");
+				Utility.PrintWithIndent(outp, indent, "<SynFnCall>");
 			}
 			Expr1.RenderXML(outp, indent + 1);
 			Expr2.RenderXML(outp, indent + 1);
@@ -74,7 +74,7 @@ namespace Syntax
 			{
 				Expr3.RenderXML(outp, indent + 1);
 			}
-			XML.PrintWithIndent(outp, indent, "</SynFnCall>");
+			Utility.PrintWithIndent(outp, indent, "</SynFnCall>");
 		}
 	}
 }

@@ -2,7 +2,7 @@ using System.IO;
 
 namespace Syntax
 {
-	using XML = Utilities.Utility;
+	using Utility = Utilities.Utility;
 
 	public class SynFunction : SynExpr
 	{
@@ -35,10 +35,10 @@ namespace Syntax
 			string n = "";
 			if (ArgNames.Length > 0)
 			{
-				n = XML.QuoteName(ArgNames[0]);
+				n = Utility.QuoteName(ArgNames[0]);
 				for (int I = 1; I < ArgNames.Length; I++)
 				{
-					n += ", " + XML.QuoteName(ArgNames[I]);
+					n += ", " + Utility.QuoteName(ArgNames[I]);
 				}
 			}
 			if (HasArgNameList)
@@ -63,11 +63,11 @@ namespace Syntax
 			string n = "";
 			for (int I = 0; I < ArgNames.Length; I++)
 			{
-				n += (I > 0 ? " " : "") + XML.XMLEscape(ArgNames[I]);
+				n += (I > 0 ? " " : "") + Utility.XMLEscape(ArgNames[I]);
 			}
-			XML.PrintWithIndent(outp, indent, "<SynFunction " + (!HasArgNameList ? "argname" : "argnames") + "=\"" + n + "\"" + (Name == null ? "" : " name=\"" + XML.XMLEscape(Name) + "\"") + ">");
+			Utility.PrintWithIndent(outp, indent, "<SynFunction " + (!HasArgNameList ? "argname" : "argnames") + "=\"" + n + "\"" + (Name == null ? "" : " name=\"" + Utility.XMLEscape(Name) + "\"") + ">");
 			Expr.RenderXML(outp, indent + 1);
-			XML.PrintWithIndent(outp, indent, "</SynFunction>");
+			Utility.PrintWithIndent(outp, indent, "</SynFunction>");
 		}
 	}
 }

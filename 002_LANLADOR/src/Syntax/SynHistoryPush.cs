@@ -3,7 +3,7 @@ using System.IO;
 namespace Syntax
 {
 	using Where = Where.Location;
-	using XML = Utilities.Utility;
+	using Utility = Utilities.Utility;
 
 	public class SynHistoryPush : SynExpr
 	{
@@ -15,12 +15,12 @@ namespace Syntax
 
 		public override string PrettyPrintInline()
 		{
-			return "nil /* History Push: " + XML.QuoteString(Id) + " */";
+			return "nil /* History Push: " + Utility.QuoteString(Id) + " */";
 		}
 
 		public override void RenderXML(TextWriter outp, int indent)
 		{
-			XML.PrintWithIndent(outp, indent, "<SynHistoryPush where=\"" + XML.XMLEscape(Id) + "\"/>");
+			Utility.PrintWithIndent(outp, indent, "<SynHistoryPush where=\"" + Utility.XMLEscape(Id) + "\"/>");
 		}
 	}
 }

@@ -2,7 +2,7 @@ using System.IO;
 
 namespace Syntax
 {
-	using XML = Utilities.Utility;
+	using Utility = Utilities.Utility;
 
 	public class SynNumber : SynExpr
 	{
@@ -20,7 +20,7 @@ namespace Syntax
 
 		public override void RenderXML(TextWriter outp, int indent)
 		{
-			XML.PrintWithIndent(outp, indent, "<SynNumber value=\"" + IntegerValue.ToString() + "\"/>");
+			Utility.PrintWithIndent(outp, indent, "<SynNumber value=\"" + IntegerValue.ToString() + "\"/>");
 		}
 	}
 }

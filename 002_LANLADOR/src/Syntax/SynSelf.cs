@@ -2,7 +2,7 @@ using System.IO;
 
 namespace Syntax
 {
-	using XML = Utilities.Utility;
+	using Utility = Utilities.Utility;
 
 	public class SynSelf : SynExpr
 	{
@@ -24,7 +24,7 @@ namespace Syntax
 		}
 
 		public override void RenderXML(TextWriter outp, int indent) {
-			XML.PrintWithIndent(outp, indent, "<SynSelf deflevel=\"" + DefiningFrame.FrameLevel.ToString() + "\" uselevel=\"" + UsingFrame.FrameLevel.ToString() + "\"/>");
+			Utility.PrintWithIndent(outp, indent, "<SynSelf deflevel=\"" + DefiningFrame.FrameLevel.ToString() + "\" uselevel=\"" + UsingFrame.FrameLevel.ToString() + "\"/>");
 		}
 	}
 }

@@ -2,7 +2,7 @@ using System.IO;
 
 namespace Syntax
 {
-	using XML = Utilities.Utility;
+	using Utility = Utilities.Utility;
 
 	public class SynString : SynExpr
 	{
@@ -15,12 +15,12 @@ namespace Syntax
 
 		public override string PrettyPrintInline()
 		{
-			return XML.QuoteString(Text);
+			return Utility.QuoteString(Text);
 		}
 
 		public override void RenderXML(TextWriter outp, int indent)
 		{
-			XML.PrintWithIndent(outp, indent, "<SynString>" + XML.XMLEscape(Text) + "</SynString>");
+			Utility.PrintWithIndent(outp, indent, "<SynString>" + Utility.XMLEscape(Text) + "</SynString>");
 		}
 	}
 }

@@ -3,7 +3,7 @@ using System.IO;
 namespace Syntax
 {
 	using Where = Where.Location;
-	using XML = Utilities.Utility;
+	using Utility = Utilities.Utility;
 
 	public class SynThrow : SynExpr
 	{
@@ -19,7 +19,7 @@ namespace Syntax
 
 		public override void RenderXML(TextWriter outp, int indent)
 		{
-			XML.PrintWithIndent(outp, indent, "<SynThrow/>");
+			Utility.PrintWithIndent(outp, indent, "<SynThrow/>");
 		}
 	}
 }

@@ -313,7 +313,7 @@ namespace Syntax {
 
     public override string PrettyPrintInline ( )
     { return SyntacticToken.PrintTokenInline (
-        (SyntacticToken) Expr,
+        Expr,
         "'catch" + ( ( ThrowName != null ) ?
           " " + Utility . QuoteName ( ThrowName ) : "" ) + ": " ,
         ""
@@ -327,7 +327,7 @@ namespace Syntax {
       string s1, string s2
     )
     { SyntacticToken . PrintToken (
-        outp, (SyntacticToken) Expr, 
+        outp, Expr, 
         actualIndent, effectiveIndent,
         HaveHanging, HaveNesting,
         s1 + "'catch" +
@@ -354,7 +354,7 @@ namespace Syntax {
     { Expr = e;
     }
     public override string PrettyPrintInline ( )
-    { return SyntacticToken.PrintTokenInline ( (SyntacticToken) Expr, "/* not returned: */", "" );
+    { return SyntacticToken.PrintTokenInline ( Expr, "/* not returned: */", "" );
     }
 
     public override void PrettyPrint (
@@ -364,7 +364,7 @@ namespace Syntax {
       string s1, string s2
     )
     { SyntacticToken.PrintToken (
-        outp, (SyntacticToken) Expr, actualIndent, effectiveIndent,
+        outp, Expr, actualIndent, effectiveIndent,
         HaveHanging, HaveNesting,
         s1 + "/* not returned: */ ", s2
       );
@@ -456,7 +456,7 @@ namespace Syntax {
 
     public override string PrettyPrintInline ( )
     { if ( FrameDefs.Count == 0 && AtEnd == null )
-      { return SyntacticToken.PrintTokenInline ( (SyntacticToken) Expr, "{", "}" );
+      { return SyntacticToken.PrintTokenInline ( Expr, "{", "}" );
       }
       return null;
     }
@@ -567,13 +567,13 @@ namespace Syntax {
     public override string PrettyPrintInline ( )
     { if ( Expr3 == null )
       { return SyntacticToken.PrintTokenInline (
-          (SyntacticToken) Expr1,
-          (SyntacticToken) Expr2, "", "'{", "}"
+          Expr1,
+          Expr2, "", "'{", "}"
         );
       }
       else
       { return SyntacticToken . PrintTokenInline (
-          (SyntacticToken) Expr1,
+          Expr1,
           Utility . MakeArrayList ( new object[] { Expr2, Expr3 } ), "", "'{", ",", "}"
         );
       }
@@ -587,7 +587,7 @@ namespace Syntax {
     )
     { bool cthrows = ( Expr1 is SynCatch || Expr1 is SynFunction );
       SyntacticToken . PrintToken (
-        outp, (SyntacticToken) Expr1,
+        outp, Expr1,
         ( Expr3 != null )
           ? Utility . MakeArrayList ( new object[] { Expr2, Expr3 } )
           : Utility . MakeArrayList ( new object[] { Expr2 } ),
@@ -614,7 +614,7 @@ namespace Syntax {
     }
 
     public override string PrettyPrintInline ( )
-    { return SyntacticToken.PrintTokenInline ( (SyntacticToken) Expr, "'ccallWithEH ", "" );
+    { return SyntacticToken.PrintTokenInline ( Expr, "'ccallWithEH ", "" );
     }
 
     public override void PrettyPrint (
@@ -624,7 +624,7 @@ namespace Syntax {
       string s1, string s2
     )
     { SyntacticToken . PrintToken (
-        outp, (SyntacticToken) Expr, 
+        outp, Expr, 
         actualIndent, effectiveIndent, HaveHanging, HaveNesting,
         s1 + "'ccallWithEH ", s2
       );

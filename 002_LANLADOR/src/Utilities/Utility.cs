@@ -91,7 +91,7 @@ namespace Utilities
       {
         foreach (string schar in CharName.Keys)
         {
-          NameChar[(string) CharName[schar]] = schar;
+          NameChar[CharName[schar]] = schar;
         }
       }
     }
@@ -287,8 +287,7 @@ namespace Utilities
 
     public static ArrayList MakeArrayList(params object[] args)
     {
-      ArrayList al = new ArrayList(args);
-      return al;
+      return new ArrayList(args);
     }
 
   }
