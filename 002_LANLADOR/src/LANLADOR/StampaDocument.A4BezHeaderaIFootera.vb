@@ -16,7 +16,7 @@ Partial Public Class StampaDocument
         ' offsetA4 restarts on every page. Together with the += 40 below, the header starts at y
         ' 80.
         offsetA4 = 40
-        Dim isev As Integer
+        Dim rbrArtikla As Integer
         Dim _offset As Integer
         Dim format1 As New StringFormat(StringFormatFlags.NoClip)
         format1.Alignment = StringAlignment.Center
@@ -37,7 +37,7 @@ Partial Public Class StampaDocument
         ev = e
         Dim fontA4 As New Font("Century Gothic", 9, FontStyle.Regular, GraphicsUnit.Point)
         Dim fontA4Bold9 As New Font("Century Gothic", 9, FontStyle.Bold, GraphicsUnit.Point)
-        Dim fontA4Bold11 As New Font("Century Gothic", 14, FontStyle.Regular, GraphicsUnit.Point)
+        Dim fontA4Naslov As New Font("Century Gothic", 14, FontStyle.Regular, GraphicsUnit.Point)
         Dim Visina As Decimal = fontA4.GetHeight
 
         offsetA4 += 40
@@ -133,24 +133,24 @@ Partial Public Class StampaDocument
         If odstampaoArtikle = False Then
             ' Resumes at the index stored when the previous page filled up. A negative index is
             ' clamped to 0.
-            For isev = If(indArtikla > 0, indArtikla, 0) To zadnjiPoslatiRacun.Items.Count - 1
-                indArtikla = isev
+            For rbrArtikla = If(indArtikla > 0, indArtikla, 0) To zadnjiPoslatiRacun.Items.Count - 1
+                indArtikla = rbrArtikla
                 Dim pdvStopaNaArtiklu As Double
                 Dim cenaSaPdv As Nullable(Of Double)
                 Dim cenaBezPorez As Nullable(Of Double)
                 Dim iznosPDV As Decimal
                 Dim stampaR As Integer
-                e.Graphics.DrawString(isev + 1, fontA4, Brushes.Black, New Rectangle(leftMargin, offsetA4, 40, Convert.ToInt32(Visina)), format1)
+                e.Graphics.DrawString(rbrArtikla + 1, fontA4, Brushes.Black, New Rectangle(leftMargin, offsetA4, 40, Convert.ToInt32(Visina)), format1)
                 e.Graphics.DrawString("123456789", fontA4, Brushes.Black, New Rectangle(75, offsetA4, 70, Convert.ToInt32(Visina)), format1)
 
 
                 ' Item names must hold the unit after the last "/". "Milk 1L/pcs" prints as "Milk
                 ' 1L" under Naziv and "pcs" under JM. With no "/", LastIndexOf gives -1 and
                 ' Remove(-1) throws.
-                Dim znaclast As String = zadnjiPoslatiRacun.Items(indArtikla).Name.LastIndexOf("/")
-                Dim takeVrednostArtikla As String = zadnjiPoslatiRacun.Items(indArtikla).Name.Substring(znaclast + 1, zadnjiPoslatiRacun.Items(indArtikla).Name.Length - (znaclast + 1))
+                Dim zadnjaKosaCrta As String = zadnjiPoslatiRacun.Items(indArtikla).Name.LastIndexOf("/")
+                Dim takeVrednostArtikla As String = zadnjiPoslatiRacun.Items(indArtikla).Name.Substring(zadnjaKosaCrta + 1, zadnjiPoslatiRacun.Items(indArtikla).Name.Length - (zadnjaKosaCrta + 1))
 
-                e.Graphics.DrawString(zadnjiPoslatiRacun.Items(indArtikla).Name.Remove(znaclast), fontA4, Brushes.Black, New Rectangle(145, offsetA4, 245, Convert.ToInt32(Visina * 3)), format2)
+                e.Graphics.DrawString(zadnjiPoslatiRacun.Items(indArtikla).Name.Remove(zadnjaKosaCrta), fontA4, Brushes.Black, New Rectangle(145, offsetA4, 245, Convert.ToInt32(Visina * 3)), format2)
                 e.Graphics.DrawString(takeVrednostArtikla, fontA4, Brushes.Black, New Rectangle(380, offsetA4, 60, Convert.ToInt32(Visina)), format1)
                 e.Graphics.DrawString(zadnjiPoslatiRacun.Items(indArtikla).Quantity, fontA4, Brushes.Black, New Rectangle(430, offsetA4, 60, Convert.ToInt32(Visina)), format3)
                 e.Graphics.DrawString(zadnjiPoslatiRacun.Items(indArtikla).UnitPrice, fontA4, Brushes.Black, New Rectangle(490, offsetA4, 80, Convert.ToInt32(Visina)), format3)
@@ -175,7 +175,7 @@ Partial Public Class StampaDocument
                 ' loop is left before odstampaoArtikle is set, so the items continue from
                 ' indArtikla, the item after this one.
                 If offsetA4 >= e.PageBounds.Height - 50 Then
-                    indArtikla = isev + 1
+                    indArtikla = rbrArtikla + 1
                     e.HasMorePages = True
                     offsetA4 = 40
 
@@ -250,7 +250,7 @@ Partial Public Class StampaDocument
                     'Prazno nista se ne radi
                 Else
                     offset(Visina, False)
-                    e.Graphics.DrawString(PrvaLinijaStampe(), fontA4Bold11, Brushes.Black, New Rectangle(180, offsetA4, 490, Convert.ToInt32(Visina + 5)), format1)
+                    e.Graphics.DrawString(PrvaLinijaStampe(), fontA4Naslov, Brushes.Black, New Rectangle(180, offsetA4, 490, Convert.ToInt32(Visina + 5)), format1)
                     offset(Visina * 2, False)
                 End If
 

@@ -39,7 +39,7 @@ Partial Public Class StampaDocument
         Dim fnt12 As New Drawing.Font("CorpoS", 9, System.Drawing.FontStyle.Regular, GraphicsUnit.Point)
         Dim fnt12B As New Drawing.Font("CorpoS", 9, System.Drawing.FontStyle.Bold, GraphicsUnit.Point)
         Dim font13 As New Drawing.Font("CorpoS", 11, System.Drawing.FontStyle.Regular, GraphicsUnit.Point)
-        Dim fonb13 As New Drawing.Font("CorpoS", 11, System.Drawing.FontStyle.Bold, GraphicsUnit.Point)
+        Dim font13Bold As New Drawing.Font("CorpoS", 11, System.Drawing.FontStyle.Bold, GraphicsUnit.Point)
         Dim font14 As New Drawing.Font("CorpoS", 12, System.Drawing.FontStyle.Bold, GraphicsUnit.Point)
         Dim fnt19 As New Drawing.Font("CorpoS", 14, System.Drawing.FontStyle.Regular, GraphicsUnit.Point)
 #End Region
@@ -113,7 +113,7 @@ Partial Public Class StampaDocument
 
         ' This marks the top of the buyer block so that the document boxes on the right start at
         ' the same height.
-        Dim offsetZa_raPRVEkOLONE As Integer = offsetA4
+        Dim offsetZaPrveKolone As Integer = offsetA4
         Dim offsetStaroT As Integer = offsetA4
         offset(visina_reda - 10, False)
         e.Graphics.DrawString("Kupac: ", fnt12, Brushes.Black, New Rectangle(offsetPocetak, offsetA4, 485, visina_reda), NearStringFormat)
@@ -134,80 +134,80 @@ Partial Public Class StampaDocument
         ' The document boxes start at the middle of the page. Both rows are 390 wide: 180 + 130 +
         ' 80 and 70 + 190 + 130.
         Dim offsetZaKolone As Integer = (e.PageSettings.PaperSize.Width / 2)
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 180, 30))
-        e.Graphics.DrawString("INTERNI BR: 204042", font14, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZa_raPRVEkOLONE + 7), 220, 30), NearStringFormat)
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 180, 30))
+        e.Graphics.DrawString("INTERNI BR: 204042", font14, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZaPrveKolone + 7), 220, 30), NearStringFormat)
         offsetZaKolone = offsetZaKolone + 180
 
 
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 130, 30))
-        e.Graphics.DrawString("Datum računa:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 130, 20))
-        e.Graphics.DrawString(modLANLADOR.zadnjiVraceniRacunPFR.sdcDateTime.ToString(), fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZa_raPRVEkOLONE + 13), 130, 20), CentriranjeStringFormat)
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 130, 30))
+        e.Graphics.DrawString("Datum računa:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 130, 20))
+        e.Graphics.DrawString(modLANLADOR.zadnjiVraceniRacunPFR.sdcDateTime.ToString(), fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZaPrveKolone + 13), 130, 20), CentriranjeStringFormat)
         offsetZaKolone = offsetZaKolone + 130
 
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 80, 30))
-        e.Graphics.DrawString("Valuta plaćanja:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 80, 20))
-        e.Graphics.DrawString(modLANLADOR.modOPCIONAPOLJAA4.Valuta, fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZa_raPRVEkOLONE + 13), 80, 20), CentriranjeStringFormat)
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 80, 30))
+        e.Graphics.DrawString("Valuta plaćanja:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 80, 20))
+        e.Graphics.DrawString(modLANLADOR.modOPCIONAPOLJAA4.Valuta, fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZaPrveKolone + 13), 80, 20), CentriranjeStringFormat)
         offsetZaKolone = (e.PageSettings.PaperSize.Width / 2)
 
-        offsetZa_raPRVEkOLONE = offsetZa_raPRVEkOLONE + 30
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 70, 30))
-        e.Graphics.DrawString("Radni nalog:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 70, 20))
-        e.Graphics.DrawString("208641", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZa_raPRVEkOLONE + 13), 70, 20), CentriranjeStringFormat)
+        offsetZaPrveKolone = offsetZaPrveKolone + 30
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 70, 30))
+        e.Graphics.DrawString("Radni nalog:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 70, 20))
+        e.Graphics.DrawString("208641", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZaPrveKolone + 13), 70, 20), CentriranjeStringFormat)
         offsetZaKolone = offsetZaKolone + 70
 
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 190, 30))
-        e.Graphics.DrawString("Datum i vreme prijema", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 190, 20))
-        e.Graphics.DrawString("28/2/2022 11:59:11 AM", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZa_raPRVEkOLONE + 13), 190, 20), CentriranjeStringFormat)
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 190, 30))
+        e.Graphics.DrawString("Datum i vreme prijema", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 190, 20))
+        e.Graphics.DrawString("28/2/2022 11:59:11 AM", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZaPrveKolone + 13), 190, 20), CentriranjeStringFormat)
         offsetZaKolone = offsetZaKolone + 190
 
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 130, 30))
-        e.Graphics.DrawString("Termin", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 130, 20))
-        e.Graphics.DrawString("28/2/2022", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZa_raPRVEkOLONE + 13), 130, 20), CentriranjeStringFormat)
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 130, 30))
+        e.Graphics.DrawString("Termin", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 130, 20))
+        e.Graphics.DrawString("28/2/2022", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZaPrveKolone + 13), 130, 20), CentriranjeStringFormat)
         ' The vehicle grid starts 20 units below the end of the buyer block. Each row spans 260 +
         ' 140 + 230 + 145 = 775 from the left margin.
-        offsetZa_raPRVEkOLONE = offsetA4 + 20
+        offsetZaPrveKolone = offsetA4 + 20
         offsetZaKolone = offsetPocetak
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 260, 30))
-        e.Graphics.DrawString("Prijemni referent:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 260, 20))
-        e.Graphics.DrawString("Primer Servis", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZa_raPRVEkOLONE + 13), 260, 20), NearStringFormat)
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 260, 30))
+        e.Graphics.DrawString("Prijemni referent:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 260, 20))
+        e.Graphics.DrawString("Primer Servis", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZaPrveKolone + 13), 260, 20), NearStringFormat)
         offsetZaKolone = offsetZaKolone + 260
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 140, 30))
-        e.Graphics.DrawString("Reg. broj:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 140, 20))
-        e.Graphics.DrawString("BG 1941DC", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZa_raPRVEkOLONE + 13), 140, 20), NearStringFormat)
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 140, 30))
+        e.Graphics.DrawString("Reg. broj:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 140, 20))
+        e.Graphics.DrawString("BG 1941DC", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZaPrveKolone + 13), 140, 20), NearStringFormat)
         offsetZaKolone = offsetZaKolone + 140
 
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 230, 30))
-        e.Graphics.DrawString("Ident. broj vozila:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 230, 20))
-        e.Graphics.DrawString("WDB89670251L939826", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZa_raPRVEkOLONE + 13), 230, 20), NearStringFormat)
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 230, 30))
+        e.Graphics.DrawString("Ident. broj vozila:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 230, 20))
+        e.Graphics.DrawString("WDB89670251L939826", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZaPrveKolone + 13), 230, 20), NearStringFormat)
         offsetZaKolone = offsetZaKolone + 230
 
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 145, 30))
-        e.Graphics.DrawString("Tip:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 145, 20))
-        e.Graphics.DrawString("ATEGO", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZa_raPRVEkOLONE + 13), 145, 20), NearStringFormat)
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 145, 30))
+        e.Graphics.DrawString("Tip:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 145, 20))
+        e.Graphics.DrawString("ATEGO", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZaPrveKolone + 13), 145, 20), NearStringFormat)
         offsetZaKolone = offsetPocetak
-        offsetZa_raPRVEkOLONE = offsetZa_raPRVEkOLONE + 30
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 260, 30))
-        e.Graphics.DrawString("Kontakt vozača:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 260, 20))
-        e.Graphics.DrawString("", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZa_raPRVEkOLONE + 13), 260, 20), NearStringFormat)
+        offsetZaPrveKolone = offsetZaPrveKolone + 30
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 260, 30))
+        e.Graphics.DrawString("Kontakt vozača:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 260, 20))
+        e.Graphics.DrawString("", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZaPrveKolone + 13), 260, 20), NearStringFormat)
         offsetZaKolone = offsetZaKolone + 260
 
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 140, 30))
-        e.Graphics.DrawString("Stanje km", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 140, 20))
-        e.Graphics.DrawString("598848", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZa_raPRVEkOLONE + 13), 140, 20), NearStringFormat)
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 140, 30))
+        e.Graphics.DrawString("Stanje km", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 140, 20))
+        e.Graphics.DrawString("598848", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZaPrveKolone + 13), 140, 20), NearStringFormat)
         offsetZaKolone = offsetZaKolone + 140
 
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 230, 30))
-        e.Graphics.DrawString("Broj motora:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 230, 20))
-        e.Graphics.DrawString("934911C0028288", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZa_raPRVEkOLONE + 13), 230, 20), NearStringFormat)
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 230, 30))
+        e.Graphics.DrawString("Broj motora:", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 230, 20))
+        e.Graphics.DrawString("934911C0028288", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZaPrveKolone + 13), 230, 20), NearStringFormat)
         offsetZaKolone = offsetZaKolone + 230
 
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 145, 30))
-        e.Graphics.DrawString("Prva registracija", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZa_raPRVEkOLONE, 145, 20))
-        e.Graphics.DrawString("15/09/2015", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZa_raPRVEkOLONE + 13), 145, 20), NearStringFormat)
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 145, 30))
+        e.Graphics.DrawString("Prva registracija", fnt8, Brushes.Black, New Rectangle(offsetZaKolone, offsetZaPrveKolone, 145, 20))
+        e.Graphics.DrawString("15/09/2015", fnt12, Brushes.Black, New Rectangle(offsetZaKolone, (offsetZaPrveKolone + 13), 145, 20), NearStringFormat)
 
         ' The cursor resumes 50 units below the top of the second vehicle row: the 30-unit box
         ' plus a 20-unit gap.
-        offsetA4 = offsetZa_raPRVEkOLONE + 50
+        offsetA4 = offsetZaPrveKolone + 50
         e.Graphics.DrawLine(linijapen, New Point(offsetPocetak, offsetA4 + 9), New Point((e.PageSettings.PaperSize.Width - (offsetPocetak)), offsetA4 + 9))
 
         ' A white box is painted over the rule drawn just above, so the centred title sits in a

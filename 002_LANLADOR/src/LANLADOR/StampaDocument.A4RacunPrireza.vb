@@ -45,7 +45,7 @@ Partial Public Class StampaDocument
         Dim font_6 As New Font("Century Gothic", 7, FontStyle.Regular, GraphicsUnit.Point)
         Dim font_8 As New Font("Century Gothic", 9, FontStyle.Regular, GraphicsUnit.Point)
         Dim font_8_bold As New Font("Century Gothic", 9, FontStyle.Bold, GraphicsUnit.Point)
-        Dim font_bold_14 As New Font("Century Gothic", 14, FontStyle.Regular, GraphicsUnit.Point)
+        Dim font14 As New Font("Century Gothic", 14, FontStyle.Regular, GraphicsUnit.Point)
         ' All row steps on the page use the font_8 line height, even for rows drawn with the bold
         ' or 14 pt fonts.
         Dim ofsetKord As Decimal = font_8.GetHeight()
@@ -59,8 +59,8 @@ Partial Public Class StampaDocument
         ' height moves offsetA4, so the text column must not be taller than the logo.
         Dim offsetLogoTekst = offsetA4
 
-        e.Graphics.DrawString("Agencija PRIREZA", font_bold_14, Brushes.Black, New Rectangle(450, offsetLogoTekst, 300, Convert.ToInt32(ofsetKord * 2)), StringFormatCentar)
-        offsetLogoTekst += font_bold_14.GetHeight()
+        e.Graphics.DrawString("Agencija PRIREZA", font14, Brushes.Black, New Rectangle(450, offsetLogoTekst, 300, Convert.ToInt32(ofsetKord * 2)), StringFormatCentar)
+        offsetLogoTekst += font14.GetHeight()
 
         e.Graphics.DrawString("Glavna 1 Grad tel: 011 000 000, 000 001", font_8, Brushes.Black, New Rectangle(450, offsetLogoTekst, 300, Convert.ToInt32(ofsetKord)), StringFormatCentar)
         offsetLogoTekst = Convert.ToInt32(offsetLogoTekst + ofsetKord)
@@ -85,7 +85,7 @@ Partial Public Class StampaDocument
         offsetA4 += ofsetKord
         offsetA4 += ofsetKord
 
-        e.Graphics.DrawString("INTERNI BROJ DOKUMENTA: " & modOPCIONAPOLJAA4.PozivNaBroj, font_bold_14, Brushes.Black, New Rectangle(offsetOpsteStampe, offsetA4, e.PageSettings.PaperSize.Width - offsetOpsteStampe, Convert.ToInt32(ofsetKord * 2)), StringFormatCentar)
+        e.Graphics.DrawString("INTERNI BROJ DOKUMENTA: " & modOPCIONAPOLJAA4.PozivNaBroj, font14, Brushes.Black, New Rectangle(offsetOpsteStampe, offsetA4, e.PageSettings.PaperSize.Width - offsetOpsteStampe, Convert.ToInt32(ofsetKord * 2)), StringFormatCentar)
         offsetA4 += ofsetKord
         offsetA4 += ofsetKord * 2
 
@@ -388,7 +388,7 @@ Partial Public Class StampaDocument
             Else
 
                 offset(ofsetKord, False)
-                e.Graphics.DrawString(PrvaLinijaStampe, font_bold_14, Brushes.Black, New Rectangle(180, offsetA4, 490, Convert.ToInt32(ofsetKord + 5)), StringFormatCentar)
+                e.Graphics.DrawString(PrvaLinijaStampe, font14, Brushes.Black, New Rectangle(180, offsetA4, 490, Convert.ToInt32(ofsetKord + 5)), StringFormatCentar)
                 offset(ofsetKord * 2, False)
 
             End If

@@ -15,7 +15,7 @@ Public Class escnet
     ''' Opens the COM port and asks the printer to report its state whenever it changes (GS a 255).
     ''' A port that can't be opened leaves the printer offline.
     ''' </summary>
-    Public Sub IncijalizujStampac(comPort As String, baudRate As String)
+    Public Sub InicijalizujStampac(comPort As String, baudRate As String)
         Try
             If port IsNot Nothing Then port.Close()
             port = New SerialPort(comPort, CInt(baudRate))
@@ -27,7 +27,7 @@ Public Class escnet
         Catch ex As Exception
             ComGreskaStampaca = True
             isPrinterOnline = False
-            GreskStampaca = ex.Message
+            GreskaStampaca = ex.Message
         End Try
     End Sub
 
@@ -127,14 +127,14 @@ Public Class escnet
     Private Sub Posalji(bajtovi As Byte())
         Try
             If COMSTAMPA Then
-                If port Is Nothing OrElse Not port.IsOpen Then IncijalizujStampac(ComPort, BaudRate)
+                If port Is Nothing OrElse Not port.IsOpen Then InicijalizujStampac(ComPort, BaudRate)
                 port.Write(bajtovi, 0, bajtovi.Length)
             Else
                 isPrinterOnline = New RawPrinterHelper().SendBytesToPrinter(POSStampac, bajtovi)
             End If
         Catch ex As Exception
             isPrinterOnline = False
-            GreskStampaca = ex.Message
+            GreskaStampaca = ex.Message
         End Try
     End Sub
 End Class

@@ -12,7 +12,7 @@ Partial Class frmMain
     Private WithEvents comboBoxAcceptLanguage As System.Windows.Forms.ComboBox
     Private WithEvents lblPAC As Label
     Private WithEvents txtPAC As TextBox
-    Private WithEvents lvlCertificateSubjectName As Label
+    Private WithEvents lblCertificateSubjectName As Label
     Private WithEvents txtCertificateName1 As TextBox
     Private WithEvents lblVSDCAddress As Label
     Private WithEvents txtVSDCAddress As TextBox

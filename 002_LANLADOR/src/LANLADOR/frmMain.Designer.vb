@@ -32,7 +32,7 @@ Partial Class frmMain
         Me.comboBoxAcceptLanguage = New System.Windows.Forms.ComboBox()
         Me.lblPAC = New System.Windows.Forms.Label()
         Me.txtPAC = New System.Windows.Forms.TextBox()
-        Me.lvlCertificateSubjectName = New System.Windows.Forms.Label()
+        Me.lblCertificateSubjectName = New System.Windows.Forms.Label()
         Me.txtCertificateName1 = New System.Windows.Forms.TextBox()
         Me.lblVSDCAddress = New System.Windows.Forms.Label()
         Me.txtVSDCAddress = New System.Windows.Forms.TextBox()
@@ -269,7 +269,7 @@ Partial Class frmMain
         Me.tabProdavacPodesavanja.Controls.Add(Me.comboBoxAcceptLanguage)
         Me.tabProdavacPodesavanja.Controls.Add(Me.lblPAC)
         Me.tabProdavacPodesavanja.Controls.Add(Me.txtPAC)
-        Me.tabProdavacPodesavanja.Controls.Add(Me.lvlCertificateSubjectName)
+        Me.tabProdavacPodesavanja.Controls.Add(Me.lblCertificateSubjectName)
         Me.tabProdavacPodesavanja.Controls.Add(Me.txtCertificateName1)
         Me.tabProdavacPodesavanja.Controls.Add(Me.lblVSDCAddress)
         Me.tabProdavacPodesavanja.Controls.Add(Me.txtVSDCAddress)
@@ -367,15 +367,15 @@ Partial Class frmMain
         Me.txtPAC.TabIndex = 64
         Me.txtPAC.Text = "YOUR_PAC"
         '
-        'lvlCertificateSubjectName
+        'lblCertificateSubjectName
         '
-        Me.lvlCertificateSubjectName.AutoSize = True
-        Me.lvlCertificateSubjectName.Location = New System.Drawing.Point(12, 5)
-        Me.lvlCertificateSubjectName.Margin = New System.Windows.Forms.Padding(2, 0, 2, 0)
-        Me.lvlCertificateSubjectName.Name = "lvlCertificateSubjectName"
-        Me.lvlCertificateSubjectName.Size = New System.Drawing.Size(104, 15)
-        Me.lvlCertificateSubjectName.TabIndex = 63
-        Me.lvlCertificateSubjectName.Text = "Sertifikovano ime:"
+        Me.lblCertificateSubjectName.AutoSize = True
+        Me.lblCertificateSubjectName.Location = New System.Drawing.Point(12, 5)
+        Me.lblCertificateSubjectName.Margin = New System.Windows.Forms.Padding(2, 0, 2, 0)
+        Me.lblCertificateSubjectName.Name = "lblCertificateSubjectName"
+        Me.lblCertificateSubjectName.Size = New System.Drawing.Size(104, 15)
+        Me.lblCertificateSubjectName.TabIndex = 63
+        Me.lblCertificateSubjectName.Text = "Sertifikovano ime:"
         '
         'txtCertificateName1
         '

@@ -12,7 +12,7 @@ Partial Public Class frmMain
     ''' Tries to open the file three times, 500 ms apart, so the wait is about 1 second at most.
     ''' Returns Nothing after the third failure, and the caller owns closing the reader.
     ''' </summary>
-    Private Function objrdr(ByVal putanja As String) As StreamReader
+    Private Function OtvoriCitac(ByVal putanja As String) As StreamReader
         Dim sr As StreamReader
 
         Try
@@ -130,7 +130,7 @@ Partial Public Class frmMain
         ' The printer is checked before sending, so a receipt is not fiscalized when it cannot be
         ' printed. Each "Yes" retry calls this method again, one level deeper.
         If ProveriStampac() = True Then
-            If VPFRiliLRPFR = 0 Then
+            If VPFRiliLPFR = 0 Then
                 PosaljiZahtev(invoiceRequest, NazivFajla, VPFRAdresa, 0)
             Else
                 PosaljiZahtev(invoiceRequest, NazivFajla, LPFRAdresa, 1)
@@ -150,8 +150,8 @@ Partial Public Class frmMain
         Try
             Dim VSDCAC As New VSDCApiProxy("", SertifikovanoIme, PAC, Jezik, 1)
 
-            Dim responce As String = VSDCAC.StatusItakse(VPFRAdresa)
-            modLANLADOR.Status = JsonConvert.DeserializeObject(Of StatusTakse)(responce)
+            Dim odgovor As String = VSDCAC.StatusItakse(VPFRAdresa)
+            modLANLADOR.Status = JsonConvert.DeserializeObject(Of StatusTakse)(odgovor)
             If Not IsNothing(modLANLADOR.Status.uid) Then
                 If modLANLADOR.Status.uid <> "" Then
                     Return "200"
@@ -196,7 +196,7 @@ Partial Public Class frmMain
             If chkLPFR.Checked = False Then
                 If ProveriDaLiJeVPFRDostupan() = "200" Then
                     PFRADRESA = VPFRAdresa
-                    VPFRiliLRPFR = 0
+                    VPFRiliLPFR = 0
                     rezimRadaVPFRLPFR = False
                 End If
             End If
@@ -219,7 +219,7 @@ Partial Public Class frmMain
             ' If the VPFR can't be reached, the request is retried once on the LPFR, passing 1 so
             ' the result is recorded as LPFR, and LPFR mode stays on. If the LPFR fails, the VPFR
             ' fallback fails, or handling the VPFR's answer fails, only the ERR file is written.
-            If VPFRiliLRPFR = 0 AndAlso odgovorVPFR Is Nothing Then
+            If VPFRiliLPFR = 0 AndAlso odgovorVPFR Is Nothing Then
                 Try
                     PFRADRESA = LPFRAdresa
                     Dim VSDCAC As New VSDCApiProxy(PFRADRESA & "/invoices", SertifikovanoIme, PAC, Jezik, 1)

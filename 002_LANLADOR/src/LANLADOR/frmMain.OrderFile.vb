@@ -84,7 +84,6 @@ Partial Public Class frmMain
 
         Dim brojacArtikala As Integer = 0
         REFUNDACIJA = False
-        Dim myTimer As New System.Windows.Forms.Timer()
         Dim FILENAME As String = Path.GetFileName(putanja)
 
 
@@ -95,7 +94,7 @@ Partial Public Class frmMain
 
         If File.Exists(putanja) Then
 
-            Dim objreader = objrdr(putanja)
+            Dim objreader = OtvoriCitac(putanja)
 
             ' A Nothing reader is reported as the file being used by another process. The error
             ' name swaps ".txt" for ".ERR" case-sensitively: "ORDER1.txt" becomes "ORDER1.ERR",
@@ -569,13 +568,13 @@ Partial Public Class frmMain
                             End If
                         Catch ex As Exception
 
-                            Dim greksa As New List(Of String)
+                            Dim greska As New List(Of String)
 
-                            greksa.Add("Došlo je do greške prilikom čitanja iz ESIR baze!")
+                            greska.Add("Došlo je do greške prilikom čitanja iz ESIR baze!")
 
                             PokaziToolTip("LANLADOR", "Došlo je do greške prilikom čitanja iz ESIR baze! Greška: 5650", ToolTipIcon.Error, 5000)
 
-                            ZapisiOdgovorUFajlu(greksa, Replace(FILENAME, ".txt", ".ERR"))
+                            ZapisiOdgovorUFajlu(greska, Replace(FILENAME, ".txt", ".ERR"))
                             objreader.Close()
                             IzbrisiFajl(putanja)
                             Exit Sub

@@ -18,8 +18,8 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
     Dim esc As New escnet
-    Dim VPFRiliLRPFR As Integer = 0
-    Dim FolderWatcherTec As System.IO.FileSystemWatcher
+    Dim VPFRiliLPFR As Integer = 0
+    Dim FolderWatcher As System.IO.FileSystemWatcher
 
     Public Sub New()
         InitializeComponent()
@@ -68,7 +68,7 @@ Partial Public Class frmMain
         End If
 
         If COMSTAMPA = True Then
-            esc.IncijalizujStampac(ComPort, BaudRate)
+            esc.InicijalizujStampac(ComPort, BaudRate)
         End If
 
         IO.Directory.CreateDirectory($"{IO.Path.GetDirectoryName(Application.ExecutablePath)}\\priprema")
@@ -120,14 +120,14 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' A checked chkLPFR means the local processor only. Otherwise the virtual one is used when it
-    ''' answers "200", falling back to the local one. VPFRiliLRPFR is 0 for virtual and 1 for local,
+    ''' answers "200", falling back to the local one. VPFRiliLPFR is 0 for virtual and 1 for local,
     ''' and rezimRadaVPFRLPFR is True for local.
     ''' </summary>
     Private Function ProveriPFRPriPokretanjuIPoveziSe() As String
         'provera da li VPFR ili LPFR
         If chkLPFR.Checked = True Then
             If ProveriStatusLPFR(LPFRAdresa) Then
-                VPFRiliLRPFR = 1
+                VPFRiliLPFR = 1
                 rezimRadaVPFRLPFR = True
                 StatusPFRa = ProveriSaKojimFiskalnimProcesoromRadi()
             Else
@@ -140,12 +140,12 @@ Partial Public Class frmMain
         Else
             If ProveriDaLiJeVPFRDostupan() = "200" Then
                 rezimRadaVPFRLPFR = False
-                VPFRiliLRPFR = 0
+                VPFRiliLPFR = 0
                 StatusPFRa = ProveriSaKojimFiskalnimProcesoromRadi()
             Else
                 If ProveriStatusLPFR(LPFRAdresa) Then
                     rezimRadaVPFRLPFR = True
-                    VPFRiliLRPFR = 1
+                    VPFRiliLPFR = 1
                     StatusPFRa = ProveriSaKojimFiskalnimProcesoromRadi()
                 Else
                     Me.lblRadSa.Invoke(New MethodInvoker(Sub() lblRadSa.Text = "Status: Nije povezan sa PFR"))
@@ -287,7 +287,7 @@ From
         Else
             COMSTAMPA = True
             COMStampac()
-            esc.IncijalizujStampac(ComPort, BaudRate)
+            esc.InicijalizujStampac(ComPort, BaudRate)
         End If
 
     End Sub
@@ -298,15 +298,15 @@ From
         Next
     End Sub
     Sub NadgledanjeFoldera()
-        Dim File As String = exportFolder
+        Dim folder As String = exportFolder
         ' Held by the form, so the watcher lives as long as the program.
-        FolderWatcherTec = New System.IO.FileSystemWatcher
-        FolderWatcherTec.Path = File
+        FolderWatcher = New System.IO.FileSystemWatcher
+        FolderWatcher.Path = folder
         ' Only file-name changes in the top folder raise events, because subdirectories are not
         ' watched by default.
-        FolderWatcherTec.NotifyFilter = IO.NotifyFilters.FileName
-        AddHandler FolderWatcherTec.Created, AddressOf OnChanged
-        FolderWatcherTec.EnableRaisingEvents = True
+        FolderWatcher.NotifyFilter = IO.NotifyFilters.FileName
+        AddHandler FolderWatcher.Created, AddressOf OnChanged
+        FolderWatcher.EnableRaisingEvents = True
     End Sub
     ''' <summary>
     ''' FileSystemWatcher raises this on a thread-pool thread, not the UI thread.

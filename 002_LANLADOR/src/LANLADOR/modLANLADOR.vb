@@ -139,7 +139,7 @@ Module modLANLADOR
     ''' posto ovo predefinisano cita uvek kao da je zavrseno
     ''' </summary>
     Public isPaperLOW As Boolean
-    Public GreskStampaca As String
+    Public GreskaStampaca As String
 
     Public Sub UpisiLog(status As String, Poruka As String, Optional idRacuna As String = "")
         Dim conn As New SQLiteConnection(("Data Source=" + (sqlLiteFajl + "; Integrated Security=true")))
@@ -276,32 +276,31 @@ Module modLANLADOR
 
     Public Function DesnoRavnanjeTekst(tekst As String, brojkolumnizauzetih As Integer, maksimalniBrojKaraktera As Integer) As String
         tekst = If(tekst, "")
-        Dim staemOvde As String = ""
+        Dim rezultat As String = ""
         ' The padding equals the width minus the occupied columns minus the text length, so the
         ' line ends exactly at the width. Example: "ПИБ:" (4) with a 9-character value at width 40
         ' gets 27 spaces. If the text is too long, the padding is zero and the line overflows.
         Dim BrojPraznihKaraktera As Integer = maksimalniBrojKaraktera - brojkolumnizauzetih
-        Dim points As Integer = BrojPraznihKaraktera - tekst.Length
-        For index As Integer = 0 To points - 1
-            staemOvde &= " "
+        Dim brojRazmaka As Integer = BrojPraznihKaraktera - tekst.Length
+        For index As Integer = 0 To brojRazmaka - 1
+            rezultat &= " "
         Next
-        staemOvde &= tekst
-        Return staemOvde
+        rezultat &= tekst
+        Return rezultat
     End Function
 
     Public Function LevoRavnanje(tekst As String, brojkolumnizauzetih As Integer, maksimalniBrojKaraktera As Integer) As String
         tekst = If(tekst, "")
-        Dim staemOvde As String = ""
+        Dim rezultat As String = ""
         Dim BrojPraznihKaraktera As Integer = maksimalniBrojKaraktera - brojkolumnizauzetih
-        Dim points As Integer = BrojPraznihKaraktera - tekst.Length
         ' Spaces are added for the width minus the occupied columns, whatever the text length.
         ' Callers pass the text's own length as occupied, so the line ends exactly at the width.
         ' Example: "Артикли:" with 8 of 40 gets 32 spaces.
         For index As Integer = 0 To BrojPraznihKaraktera - 1
-            staemOvde &= " "
+            rezultat &= " "
         Next
-        staemOvde = tekst & staemOvde
-        Return staemOvde
+        rezultat = tekst & rezultat
+        Return rezultat
     End Function
 
     Public Function CentrirajString(tekst As String, totalLength As Integer) As String
