@@ -242,11 +242,11 @@ Partial Public Class StampaDocument
                 offset(5, False)
                 e.Graphics.DrawLine(New Pen(Color.Black, 0.5F), New Point(width, offsetA4), New Point(rightMargin, offsetA4))
 
-                Dim tipFakture As Boolean = zadnjiPoslatiRacun.InvoiceType = 0
+                Dim tipFakture As Boolean = zadnjiPoslatiRacun.InvoiceType = InvoiceType.Normal
 
                 ' For InvoiceType 0 or 4, the second, larger title line is skipped. Every other
                 ' type repeats PrvaLinijaStampe in the 14 pt font.
-                If zadnjiPoslatiRacun.InvoiceType = 4 OrElse tipFakture = True Then
+                If zadnjiPoslatiRacun.InvoiceType = InvoiceType.Advance OrElse tipFakture = True Then
                     'Prazno nista se ne radi
                 Else
                     offset(Visina, False)
@@ -315,7 +315,7 @@ Partial Public Class StampaDocument
 
                 ' InvoiceType 0 or 4 gets VratiFooterFiskalniNeFiskalniA4(False) and a rule 8
                 ' units down. All other types get True and a rule 12 units down.
-                If zadnjiPoslatiRacun.InvoiceType = 4 OrElse zadnjiPoslatiRacun.InvoiceType = 0 Then
+                If zadnjiPoslatiRacun.InvoiceType = InvoiceType.Advance OrElse zadnjiPoslatiRacun.InvoiceType = InvoiceType.Normal Then
                     e.Graphics.DrawLine(p, New Point(leftMargin, offsetA4 + 8), New Point(e.PageSettings.PaperSize.Width - leftMargin, offsetA4 + 8))
                     Dim r As New Rectangle(335, offsetA4, 180, 20)
                     e.Graphics.DrawRectangle(Pens.White, r)

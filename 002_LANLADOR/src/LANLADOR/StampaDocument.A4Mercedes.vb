@@ -364,9 +364,9 @@ Partial Public Class StampaDocument
 
                 e.Graphics.DrawString(SaPDVom.ToString("n2", SrbijaStandardFormatBrojeva), fnt12, Brushes.Black, New Rectangle(620, offsetA4, 80, visina_reda), FarStringFormat)
 
-                ' For refund transactions (TransactionType = 1) the line total gets a leading
+                ' For refund transactions (TransactionType.Refund) the line total gets a leading
                 ' minus sign.
-                e.Graphics.DrawString((If(zadnjiPoslatiRacun.TransactionType = 1, "-", "")) & zadnjiPoslatiRacun.Items(indArtikla).TotalAmount, fnt12, Brushes.Black, New Rectangle(690, offsetA4, 100, visina_reda), FarStringFormat)
+                e.Graphics.DrawString((If(zadnjiPoslatiRacun.TransactionType = VSDCRequestSubmitter.Models.TransactionType.Refund, "-", "")) & zadnjiPoslatiRacun.Items(indArtikla).TotalAmount, fnt12, Brushes.Black, New Rectangle(690, offsetA4, 100, visina_reda), FarStringFormat)
 
                 ' The row count comes from the name length divided by 35, a part row counting as
                 ' a whole one. For example, a 70-character name advances two row heights, and so
@@ -408,7 +408,7 @@ Partial Public Class StampaDocument
             ' PocetniKraj remembers the top of the totals column. The QR code is drawn later at
             ' that same height in the left half of the page, so the two sit side by side.
             PocetniKraj = offsetA4
-            e.Graphics.DrawString(If(zadnjiPoslatiRacun.TransactionType = 1, "Ukupna refundacija: ", "Ukupan iznos: "), fnt12, Brushes.Black, New Rectangle(470, offsetA4, sirina, visina_reda), NearStringFormat)
+            e.Graphics.DrawString(If(zadnjiPoslatiRacun.TransactionType = VSDCRequestSubmitter.Models.TransactionType.Refund, "Ukupna refundacija: ", "Ukupan iznos: "), fnt12, Brushes.Black, New Rectangle(470, offsetA4, sirina, visina_reda), NearStringFormat)
             e.Graphics.DrawString(zadnjiVraceniRacunPFR.totalAmount.ToString("n2", SrbijaStandardFormatBrojeva), fnt12, Brushes.Black, New Rectangle(470, offsetA4, sirinaKoloneIznosa, visina_reda), FarStringFormat)
             offset(visina_reda, False)
             ' The advance and VAT-on-advance rows, and their cursor advances, appear only when an
@@ -486,7 +486,7 @@ Partial Public Class StampaDocument
 
             ' For InvoiceType 0 or 4 nothing is printed here. Any other type repeats
             ' PrvaLinijaStampe in the large font under the payments.
-            If zadnjiPoslatiRacun.InvoiceType = 0 Or zadnjiPoslatiRacun.InvoiceType = 4 Then
+            If zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Normal Or zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Advance Then
             Else
                 offset(visina_reda, False)
                 e.Graphics.DrawString(PrvaLinijaStampe, fnt19, Brushes.Black, New Rectangle(offsetPocetak + 155, offsetA4, 490, visina_reda + 5), CentriranjeStringFormat)
@@ -553,7 +553,7 @@ Partial Public Class StampaDocument
         offset(visina_reda, False)
         ' The footer text and the rule offset depend on the same InvoiceType test used above the
         ' tax summary.
-        If zadnjiPoslatiRacun.InvoiceType = 0 Or zadnjiPoslatiRacun.InvoiceType = 4 Then
+        If zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Normal Or zadnjiPoslatiRacun.InvoiceType = VSDCRequestSubmitter.Models.InvoiceType.Advance Then
 
             'IZMENA!
             e.Graphics.DrawLine(linijapen, New Point(offsetPocetak, offsetA4 + 8), New Point((e.PageSettings.PaperSize.Width - (offsetPocetak)), offsetA4 + 8))

@@ -536,11 +536,11 @@ Partial Public Class frmMain
 
                                     ' This reads InvoiceType as set so far, so #REFBROJ must
                                     ' follow the command line to have effect. AvansUplaceno and
-                                    ' AvansPDV are loaded only when the type equals 0 and
+                                    ' AvansPDV are loaded only when the type is Normal and
                                     ' VrstaRacuna ends in "АР". Otherwise they keep their earlier
                                     ' values, since this method never resets them. A VrstaRacuna
                                     ' shorter than two characters throws and is swallowed.
-                                    If invoiceRequest.InvoiceType = 0 Then
+                                    If invoiceRequest.InvoiceType = InvoiceType.Normal Then
 
                                         If Dt.Rows(0).Item(2).ToString.Substring(Dt.Rows(0).Item(2).ToString.Length - 2, 2) = "АР" Then
 

@@ -353,7 +353,7 @@ Module modLANLADOR
 
         ' InvoiceType 1, 2 and 3 are the types labelled pro-forma, copy and training by
         ' VrstaRacunaITIPtransakcije, so they set ovoNijeFiskalniRacun. Types 0 and 4 clear it.
-        If artikli.InvoiceType = 2 Or artikli.InvoiceType = 1 Or artikli.InvoiceType = 3 Then
+        If artikli.InvoiceType = InvoiceType.Copy Or artikli.InvoiceType = InvoiceType.ProForma Or artikli.InvoiceType = InvoiceType.Training Then
             ovoNijeFiskalniRacun = True
         Else
             ovoNijeFiskalniRacun = False
@@ -457,7 +457,7 @@ Module modLANLADOR
 
             ' For TransactionType 1 the sign of the line total is flipped before printing.
             ' totalArticleAmount still adds the unflipped TotalAmount.
-            Dim artikluPriceDecimal As Decimal = CDec(If(artikli.TransactionType = 1, (artikli.Items(brojac).TotalAmount / -1).ToString, artikli.Items(brojac).TotalAmount.ToString))
+            Dim artikluPriceDecimal As Decimal = CDec(If(artikli.TransactionType = TransactionType.Refund, (artikli.Items(brojac).TotalAmount / -1).ToString, artikli.Items(brojac).TotalAmount.ToString))
             Dim artikluTotalAmountTaxCurrentArray As String = DesnoRavnanjeTekst(artikluPriceDecimal.ToString("n2", SrbijaStandardFormatBrojeva), artikluPricePrice.Length + artikluQuantity.Length, 40)
 
 
@@ -468,7 +468,7 @@ Module modLANLADOR
 
         sklopeniRacun &= "----------------------------------------" & vbNewLine
         ' TransactionType 0 gets the sale label; any other value gets the refund label.
-        If artikli.TransactionType = 0 Then
+        If artikli.TransactionType = TransactionType.Sale Then
             'Totalni iznos, preporuka je da se usaglasi, jer verovatno nemamo samo jedan pdv
             tekstZaWhile = "Укупан износ:"
             sklopeniRacun &= tekstZaWhile & DesnoRavnanjeTekst(racun.totalAmount.ToString("n2", SrbijaStandardFormatBrojeva), tekstZaWhile.Length, 40) & vbNewLine
@@ -518,7 +518,7 @@ Module modLANLADOR
             ' This checks the module-level zadnjiPoslatiRacun, not the artikli parameter, so that
             ' field must already hold the invoice being printed. The banner is added only when
             ' NacinStampe is "ESC".
-            If zadnjiPoslatiRacun.InvoiceType = 2 Or zadnjiPoslatiRacun.InvoiceType = 3 Or zadnjiPoslatiRacun.InvoiceType = 1 Then
+            If zadnjiPoslatiRacun.InvoiceType = InvoiceType.Copy Or zadnjiPoslatiRacun.InvoiceType = InvoiceType.Training Or zadnjiPoslatiRacun.InvoiceType = InvoiceType.ProForma Then
 
                 sklopeniRacun &= "========================================" & vbNewLine
                 sklopeniRacun &= DuplaVisina
@@ -588,29 +588,29 @@ Module modLANLADOR
     Private Function VrstaRacunaITIPtransakcije(racun As InvoiceRequest) As String
         ' TransactionType 0 selects the sale labels and any other value the refund labels. An
         ' InvoiceType outside 0 to 4 falls through to an empty string, so no type line is printed.
-        If racun.TransactionType = 0 Then
+        If racun.TransactionType = TransactionType.Sale Then
             'Ujedno nam govori da li je Prodaja ili Refundacija trenutno
-            If racun.InvoiceType = 4 Then
+            If racun.InvoiceType = InvoiceType.Advance Then
                 Return "-------------АВАНС ПРОДАЈА--------------" & vbNewLine
-            ElseIf racun.InvoiceType = 2 Then
+            ElseIf racun.InvoiceType = InvoiceType.Copy Then
                 Return "-------------КОПИЈА ПРОДАЈА-------------" & vbNewLine
-            ElseIf racun.InvoiceType = 0 Then
+            ElseIf racun.InvoiceType = InvoiceType.Normal Then
                 Return "-------------ПРОМЕТ ПРОДАЈА-------------" & vbNewLine
-            ElseIf racun.InvoiceType = 1 Then
+            ElseIf racun.InvoiceType = InvoiceType.ProForma Then
                 Return "-----------ПРЕДРАЧУН ПРОДАЈА------------" & vbNewLine
-            ElseIf racun.InvoiceType = 3 Then
+            ElseIf racun.InvoiceType = InvoiceType.Training Then
                 Return "-------------ОБУКА ПРОДАЈА--------------" & vbNewLine
             End If
         Else
-            If racun.InvoiceType = 4 Then
+            If racun.InvoiceType = InvoiceType.Advance Then
                 Return "-----------АВАНС РЕФУНДАЦИЈА------------" & vbNewLine
-            ElseIf racun.InvoiceType = 2 Then
+            ElseIf racun.InvoiceType = InvoiceType.Copy Then
                 Return "-----------КОПИЈА РЕФУНДАЦИЈА-----------" & vbNewLine
-            ElseIf racun.InvoiceType = 0 Then
+            ElseIf racun.InvoiceType = InvoiceType.Normal Then
                 Return "-----------ПРОМЕТ РЕФУНДАЦИЈА-----------" & vbNewLine
-            ElseIf racun.InvoiceType = 1 Then
+            ElseIf racun.InvoiceType = InvoiceType.ProForma Then
                 Return "---------ПРЕДРАЧУН РЕФУНДАЦИЈА----------" & vbNewLine
-            ElseIf racun.InvoiceType = 3 Then
+            ElseIf racun.InvoiceType = InvoiceType.Training Then
                 Return "-----------ОБУКА РЕФУНДАЦИЈА------------" & vbNewLine
             End If
         End If
@@ -621,7 +621,7 @@ Module modLANLADOR
     Public Function VratiRacun36Karaktera(racun As Root, artikli As InvoiceRequest) As String
         Dim sklopeniRacun As String = ""
 
-        If artikli.InvoiceType = 2 Or artikli.InvoiceType = 1 Or artikli.InvoiceType = 3 Then
+        If artikli.InvoiceType = InvoiceType.Copy Or artikli.InvoiceType = InvoiceType.ProForma Or artikli.InvoiceType = InvoiceType.Training Then
             ovoNijeFiskalniRacun = True
         Else
             ovoNijeFiskalniRacun = False
@@ -719,7 +719,7 @@ Module modLANLADOR
             Dim artikluQuantity As String = DesnoRavnanjeTekst(artikli.Items(brojac).Quantity.ToString, artikluPricePrice.Length, 24)
 
 
-            Dim artikluPriceDecimal As Decimal = CDec(If(artikli.TransactionType = 1, (artikli.Items(brojac).TotalAmount / -1).ToString, artikli.Items(brojac).TotalAmount.ToString))
+            Dim artikluPriceDecimal As Decimal = CDec(If(artikli.TransactionType = TransactionType.Refund, (artikli.Items(brojac).TotalAmount / -1).ToString, artikli.Items(brojac).TotalAmount.ToString))
             Dim artikluTotalAmountTaxCurrentArray As String = DesnoRavnanjeTekst(artikluPriceDecimal.ToString("n2", SrbijaStandardFormatBrojeva), artikluPricePrice.Length + artikluQuantity.Length, 36)
 
 
@@ -729,7 +729,7 @@ Module modLANLADOR
         Next
 
         sklopeniRacun &= "------------------------------------" & vbNewLine
-        If artikli.TransactionType = 0 Then
+        If artikli.TransactionType = TransactionType.Sale Then
             'Totalni iznos, preporuka je da se usaglasi, jer verovatno nemamo samo jedan pdv
             tekstZaWhile = "Укупан износ:"
             ' Amounts in this layout are formatted with the current culture, not
@@ -775,7 +775,7 @@ Module modLANLADOR
         If NacinStampe = "ESC" Then
             ' As in the 40-column layout, the banner depends on zadnjiPoslatiRacun and
             ' NacinStampe, not on artikli.
-            If zadnjiPoslatiRacun.InvoiceType = 2 Or zadnjiPoslatiRacun.InvoiceType = 3 Or zadnjiPoslatiRacun.InvoiceType = 1 Then
+            If zadnjiPoslatiRacun.InvoiceType = InvoiceType.Copy Or zadnjiPoslatiRacun.InvoiceType = InvoiceType.Training Or zadnjiPoslatiRacun.InvoiceType = InvoiceType.ProForma Then
                 sklopeniRacun &= "====================================" & vbNewLine
                 sklopeniRacun &= DuplaVisina
                 sklopeniRacun &= CentrirajString("ОВО НИЈЕ ФИСКАЛНИ РАЧУН", 36) & vbNewLine
@@ -838,29 +838,29 @@ Module modLANLADOR
 
     Private Function VrstaRacunaITIPtransakcije36(racun As InvoiceRequest) As String
         ' Same mapping as the 40-column version, with banners exactly 36 characters wide.
-        If racun.TransactionType = 0 Then
+        If racun.TransactionType = TransactionType.Sale Then
             'Ujedno nam govori da li je Prodaja ili Refundacija trenutno
-            If racun.InvoiceType = 4 Then
+            If racun.InvoiceType = InvoiceType.Advance Then
                 Return "-----------АВАНС ПРОДАЈА------------" & vbNewLine
-            ElseIf racun.InvoiceType = 2 Then
+            ElseIf racun.InvoiceType = InvoiceType.Copy Then
                 Return "-----------КОПИЈА ПРОДАЈА-----------" & vbNewLine
-            ElseIf racun.InvoiceType = 0 Then
+            ElseIf racun.InvoiceType = InvoiceType.Normal Then
                 Return "-----------ПРОМЕТ ПРОДАЈА-----------" & vbNewLine
-            ElseIf racun.InvoiceType = 1 Then
+            ElseIf racun.InvoiceType = InvoiceType.ProForma Then
                 Return "---------ПРЕДРАЧУН ПРОДАЈА----------" & vbNewLine
-            ElseIf racun.InvoiceType = 3 Then
+            ElseIf racun.InvoiceType = InvoiceType.Training Then
                 Return "-----------ОБУКА ПРОДАЈА------------" & vbNewLine
             End If
         Else
-            If racun.InvoiceType = 4 Then
+            If racun.InvoiceType = InvoiceType.Advance Then
                 Return "---------АВАНС РЕФУНДАЦИЈА----------" & vbNewLine
-            ElseIf racun.InvoiceType = 2 Then
+            ElseIf racun.InvoiceType = InvoiceType.Copy Then
                 Return "---------КОПИЈА РЕФУНДАЦИЈА---------" & vbNewLine
-            ElseIf racun.InvoiceType = 0 Then
+            ElseIf racun.InvoiceType = InvoiceType.Normal Then
                 Return "---------ПРОМЕТ РЕФУНДАЦИЈА---------" & vbNewLine
-            ElseIf racun.InvoiceType = 1 Then
+            ElseIf racun.InvoiceType = InvoiceType.ProForma Then
                 Return "-------ПРЕДРАЧУН РЕФУНДАЦИЈА--------" & vbNewLine
-            ElseIf racun.InvoiceType = 3 Then
+            ElseIf racun.InvoiceType = InvoiceType.Training Then
                 Return "---------ОБУКА РЕФУНДАЦИЈА----------" & vbNewLine
             End If
         End If
