@@ -36,7 +36,6 @@ Partial Public Class StampaDocument
 
         ev = e
         Dim fontA4 As New Font("Century Gothic", 9, FontStyle.Regular, GraphicsUnit.Point)
-        Dim fontA4Bold9 As New Font("Century Gothic", 9, FontStyle.Bold, GraphicsUnit.Point)
         Dim fontA4Naslov As New Font("Century Gothic", 14, FontStyle.Regular, GraphicsUnit.Point)
         Dim Visina As Decimal = fontA4.GetHeight
 

@@ -35,11 +35,9 @@ Partial Public Class StampaDocument
         ev = e
 #Region "Fontovi"
         Dim fnt8 As New Drawing.Font("CorpoS", 7, System.Drawing.FontStyle.Regular, GraphicsUnit.Point)
-        Dim fnt10 As New Drawing.Font("CorpoS", 8, System.Drawing.FontStyle.Regular, GraphicsUnit.Point)
         Dim fnt12 As New Drawing.Font("CorpoS", 9, System.Drawing.FontStyle.Regular, GraphicsUnit.Point)
         Dim fnt12B As New Drawing.Font("CorpoS", 9, System.Drawing.FontStyle.Bold, GraphicsUnit.Point)
         Dim font13 As New Drawing.Font("CorpoS", 11, System.Drawing.FontStyle.Regular, GraphicsUnit.Point)
-        Dim font13Bold As New Drawing.Font("CorpoS", 11, System.Drawing.FontStyle.Bold, GraphicsUnit.Point)
         Dim font14 As New Drawing.Font("CorpoS", 12, System.Drawing.FontStyle.Bold, GraphicsUnit.Point)
         Dim fnt19 As New Drawing.Font("CorpoS", 14, System.Drawing.FontStyle.Regular, GraphicsUnit.Point)
 #End Region
@@ -114,7 +112,6 @@ Partial Public Class StampaDocument
         ' This marks the top of the buyer block so that the document boxes on the right start at
         ' the same height.
         Dim offsetZaPrveKolone As Integer = offsetA4
-        Dim offsetStaroT As Integer = offsetA4
         offset(visina_reda - 10, False)
         e.Graphics.DrawString("Kupac: ", fnt12, Brushes.Black, New Rectangle(offsetPocetak, offsetA4, 485, visina_reda), NearStringFormat)
         offsetA4 = offsetA4 + visina_reda

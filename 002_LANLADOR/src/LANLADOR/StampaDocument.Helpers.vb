@@ -156,36 +156,27 @@ Partial Public Class StampaDocument
 
 #Region "IstampajRacuneImageLevel"
     Private Function IscrtajRacun() As Bitmap
-        Dim YY As Integer = 50
-        Dim XX As Integer = 50
         Dim px As Integer = 20
-        Dim sj As New StringFormat(StringFormatFlags.NoClip)
-        sj.Alignment = StringAlignment.Center
-        sj.LineAlignment = StringAlignment.Center
-
 
         Dim sl As New StringFormat(StringFormatFlags.NoClip)
         sl.Alignment = StringAlignment.Near
         sl.LineAlignment = StringAlignment.Near
 
-        Dim sd As New StringFormat(StringFormatFlags.NoClip)
-        sd.Alignment = StringAlignment.Far
-
         ' Height comes from the number of 40-character lines. For 95 characters: 95 \ 40 = 2,
-        ' kontr = 40, bitmap height = 280.
-        Dim mod2 = tekst.Length \ 40
-        Dim kontr = mod2 * px
+        ' visinaTeksta = 40, bitmap height = 280.
+        Dim brojLinija = tekst.Length \ 40
+        Dim visinaTeksta = brojLinija * px
 
-        Dim b As Bitmap = New Bitmap(325, kontr + 240)
+        Dim b As Bitmap = New Bitmap(325, visinaTeksta + 240)
         Dim g As Graphics = Graphics.FromImage(b)
         g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
         ' Remove fails if tekst has fewer than 42 characters; otherwise its last 42 characters are
         ' left out of the printed text.
-        g.DrawString(tekst.Remove(tekst.Length - 42), New Font("Consolas", 8.0, FontStyle.Bold, GraphicsUnit.Point), Brushes.Black, New Rectangle(0, 0, 325, kontr - 30), sl)
-        px += kontr
+        g.DrawString(tekst.Remove(tekst.Length - 42), New Font("Consolas", 8.0, FontStyle.Bold, GraphicsUnit.Point), Brushes.Black, New Rectangle(0, 0, 325, visinaTeksta - 30), sl)
+        px += visinaTeksta
 
         ' The QR top sits 85 pixels above the running px, so it overlaps the bottom of the text
-        ' rectangle. The closing line below it ends at kontr + 240, the bitmap's height.
+        ' rectangle. The closing line below it ends at visinaTeksta + 240, the bitmap's height.
         g.DrawImage(qr, New Rectangle(10, px - 105, 300, 300))
         px += 200
 

@@ -173,12 +173,9 @@ Partial Public Class StampaDocument
 
         e.Graphics.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
         e.Graphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-        Dim marginX As Integer = 50
-        Dim marginY As Integer = 50
         Dim fontOsnovni As Font
 
         Dim visinaStampe As Decimal
-        Dim visinaStampe2 As Decimal = 0
         ' KinezStampac selects a smaller font size, 6.65 instead of 7.1, on the 57 mm width.
         If KinezStampac = True Then
             fontOsnovni = New Font("Monoid", 6.65, FontStyle.Regular, GraphicsUnit.Point)
@@ -190,24 +187,11 @@ Partial Public Class StampaDocument
 
         Dim fontZaBold As Font = New Font("Monoid", 6.7, FontStyle.Bold, GraphicsUnit.Point)
 
-        Dim fontNaziva As Font = New Font("Monoid", 10, FontStyle.Bold, GraphicsUnit.Point)
-        Dim fontUkupna As Font = New Font("Monoid", 9, FontStyle.Bold, GraphicsUnit.Point)
-
-        Dim centerStringFormat As New StringFormat(StringFormatFlags.NoClip)
-        centerStringFormat.Alignment = StringAlignment.Center
-        centerStringFormat.LineAlignment = StringAlignment.Center
-
         Dim leftTopStringFormat As New StringFormat(StringFormatFlags.NoClip)
         leftTopStringFormat.Alignment = StringAlignment.Near
         leftTopStringFormat.LineAlignment = StringAlignment.Near
 
-        Dim rightStringFormat As New StringFormat(StringFormatFlags.NoClip)
-        rightStringFormat.Alignment = StringAlignment.Far
-
-
         Dim ukupnaVisinaHeader As Decimal = 0
-
-        Dim ukupnaVisina As Decimal = 0
 
         Dim brLinija As Decimal = 0
         ' The text box height is the character count divided by 36, plus one line, times the font
@@ -233,12 +217,9 @@ Partial Public Class StampaDocument
 
         e.Graphics.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
         e.Graphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-        Dim marginX As Integer = 50
-        Dim marginY As Integer = 50
         Dim fontOsnovni As Font
         Dim qrSize As Integer
         Dim visinaStampe As Decimal
-        Dim visinaStampe2 As Decimal = 0
         If SirinaStampe = "57" Then
 
 
@@ -262,19 +243,11 @@ Partial Public Class StampaDocument
         Dim fontNaziva As Font = New Font("Consolas", 10, FontStyle.Regular, GraphicsUnit.Point)
         Dim fontUkupna As Font = New Font("Consolas", 9, FontStyle.Regular, GraphicsUnit.Point)
 
-        Dim centerStringFormat As New StringFormat(StringFormatFlags.NoClip)
-        centerStringFormat.Alignment = StringAlignment.Center
-        centerStringFormat.LineAlignment = StringAlignment.Center
-
         Dim leftTopStringFormat As New StringFormat(StringFormatFlags.NoClip)
         leftTopStringFormat.Alignment = StringAlignment.Near
         leftTopStringFormat.LineAlignment = StringAlignment.Near
 
-        Dim rightStringFormat As New StringFormat(StringFormatFlags.NoClip)
-        rightStringFormat.Alignment = StringAlignment.Far
-
         Dim ukupanTekstZaStampu = racunNizOdDvaSloga(0).ToString.Replace(vbCrLf, "") + racunNizOdDvaSloga(1).ToString.Replace(vbCrLf, "")
-        Dim ukupniBrojLinija As Integer = ukupanTekstZaStampu.Length - 42
         Dim zaglavlje = racunNizOdDvaSloga(0).ToString.Replace(vbCrLf, "")
         Dim ostatakTekstaPosleZaglavlja = racunNizOdDvaSloga(1).ToString.Replace(vbCrLf, "")
         Dim zaglavljeVelicina As Integer = zaglavlje.Length

@@ -441,7 +441,6 @@ Module modLANLADOR
         sklopeniRacun &= "========================================" & vbNewLine
         sklopeniRacun &= "Назив   Цена          Кол.        Укупно" & vbNewLine
 
-        Dim totalArticleAmount As Decimal = 0.0
         For brojac As Integer = 0 To (artikli.Items.Count - 1)
             For Each i In ViseLinijaPoBrojuKaraktera(artikli.Items(brojac).Name, 40)
                 sklopeniRacun &= LevoRavnanje(i, i.Length, 40) & vbNewLine
@@ -456,12 +455,10 @@ Module modLANLADOR
             Dim artikluQuantity As String = DesnoRavnanjeTekst(artikli.Items(brojac).Quantity.Value.ToString("n2", SrbijaStandardFormatBrojeva), artikluPricePrice.Length, 26)
 
             ' For TransactionType 1 the sign of the line total is flipped before printing.
-            ' totalArticleAmount still adds the unflipped TotalAmount.
             Dim artikluPriceDecimal As Decimal = CDec(If(artikli.TransactionType = TransactionType.Refund, (artikli.Items(brojac).TotalAmount / -1).ToString, artikli.Items(brojac).TotalAmount.ToString))
             Dim artikluTotalAmountTaxCurrentArray As String = DesnoRavnanjeTekst(artikluPriceDecimal.ToString("n2", SrbijaStandardFormatBrojeva), artikluPricePrice.Length + artikluQuantity.Length, 40)
 
 
-            totalArticleAmount += artikli.Items(brojac).TotalAmount
 
             sklopeniRacun &= artikluPricePrice.ToString(SrbijaStandardFormatBrojeva) & artikluQuantity.ToString(SrbijaStandardFormatBrojeva) & artikluTotalAmountTaxCurrentArray.ToString(SrbijaStandardFormatBrojeva) & vbNewLine
         Next
@@ -706,7 +703,6 @@ Module modLANLADOR
         sklopeniRacun &= "Назив   Цена        Кол.      Укупно" & vbNewLine
 
 
-        Dim totalArticleAmount As Decimal = 0.0
         For brojac As Integer = 0 To (artikli.Items.Count - 1)
             For Each i In ViseLinijaPoBrojuKaraktera(artikli.Items(brojac).Name, 36)
                 sklopeniRacun &= LevoRavnanje(i, i.Length, 36) & vbNewLine
@@ -723,7 +719,6 @@ Module modLANLADOR
             Dim artikluTotalAmountTaxCurrentArray As String = DesnoRavnanjeTekst(artikluPriceDecimal.ToString("n2", SrbijaStandardFormatBrojeva), artikluPricePrice.Length + artikluQuantity.Length, 36)
 
 
-            totalArticleAmount += artikli.Items(brojac).TotalAmount
 
             sklopeniRacun &= artikluPricePrice & artikluQuantity & artikluTotalAmountTaxCurrentArray & vbNewLine
         Next
